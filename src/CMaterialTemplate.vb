@@ -17,6 +17,7 @@ Partial Class CMaterialTemplate
     Implements ECapeInvalidArgument
     Dim m_fp As FluidPackage
     Dim m_parent As ActiveXtension
+    Dim m_error As CapeErrorCO
 
 
     Private Sub Class_Initialize_Renamed()
@@ -121,7 +122,7 @@ error_handler:
             m_obj.SetCOMThermoModel((m_parent.vaporModel), (m_parent.liquidModel))
         End If
         If streamRemove Then
-            m_hyCase.Flowsheet.Streams.Remove("temporalProcStreamCAPEOPEN")
+            templateFlsw.Streams.Remove("temporalProcStreamCAPEOPEN")
         End If
         Exit Function
 ' Any failure records an ECapeUnknownHR error and returns Nothing. Steps after the failure are

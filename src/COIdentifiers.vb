@@ -422,9 +422,9 @@ Module COIdentifiers
 
     Public Function acceptsOnlyOverall(ByRef nonConstProp As String) As Boolean
         acceptsOnlyOverall = True
-        Select Case Utils.CaseId(nonConstProp)
+        Select Case CapeId(nonConstProp)
             ' Temperature, pressure and totalFlow are only meaningful for the whole stream.
-            Case Utils.CaseId(PpTEMPERATURE), Utils.CaseId(PpPRESSURE), Utils.CaseId(PpTOTALFLOW)
+            Case CapeId(PpTEMPERATURE), CapeId(PpPRESSURE), CapeId(PpTOTALFLOW)
             Case Else
                 acceptsOnlyOverall = False
         End Select
@@ -659,12 +659,12 @@ noComponentIdentifier:
         End Select
     End Function
     Public Function portDirectionVal(ByRef dir_Renamed As String) As CapePortDirection
-        Select Case CaseId(dir_Renamed)
-            Case CaseId(INLET_STR)
+        Select Case CapeId(dir_Renamed)
+            Case CapeId(INLET_STR)
                 portDirectionVal = CapePortDirection.CAPE_INLET
-            Case CaseId(OUTLET_STR)
+            Case CapeId(OUTLET_STR)
                 portDirectionVal = CapePortDirection.CAPE_OUTLET
-            Case CaseId(INLET_OUTLET_STR)
+            Case CapeId(INLET_OUTLET_STR)
                 portDirectionVal = CapePortDirection.CAPE_INLET_OUTLET
             ' For an unknown name an error is reported, and the result stays at the enum's default
             ' value.

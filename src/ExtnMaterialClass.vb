@@ -401,45 +401,4 @@ ErrorHandleComp:
 
     End Sub
 
-    '-------------------------------------------------------------------------------
-    'some useful less used functions
-    '-------------------------------------------------------------------------------
-
-    Private Function CheckSAFEARRAY(ByRef rgArray As Object, ByRef lngType As Integer, ByRef lngLowerBound As Integer, ByRef lngUpperBound As Integer, Optional ByRef lngSize As Object = Nothing) As Boolean
-        Dim blnReturn As Boolean
-        blnReturn = True
-        ' The bounds are returned only when the type matches. Otherwise the caller's bound
-        ' variables are left unchanged.
-        If VarType(rgArray) <> lngType Then
-            blnReturn = False
-        Else
-            lngLowerBound = LBound(rgArray)
-            lngUpperBound = UBound(rgArray)
-            If Not IsNothing(lngSize) Then
-                ' With a size given, a zero-based array must span exactly lngSize elements. For
-                ' example, size 3 needs bounds 0..2.
-                If Not ((lngLowerBound = 0 And (lngUpperBound - lngLowerBound) = lngSize - 1) Or  'zero-based
-                        (lngLowerBound = 1 And (lngUpperBound - lngLowerBound) = lngSize)) Then  'one-based
-                    blnReturn = False
-                End If
-            Else
-                If Not ((lngLowerBound = 0 Or lngLowerBound = 1) And (lngUpperBound >= lngUpperBound)) Then
-                    blnReturn = False
-                End If
-            End If
-        End If
-        CheckSAFEARRAY = blnReturn
-    End Function
-
-    Private Function CheckVARIANT(ByRef var As Object) As Boolean
-        ' The result is True only when LBound succeeds, which means var is an array. Any error
-        ' gives False.
-        On Error GoTo ErrorHandler
-        CheckVARIANT = True
-        LBound(var)
-        Exit Function
-ErrorHandler:     'not array
-        CheckVARIANT = False
-        Exit Function
-    End Function
 End Class

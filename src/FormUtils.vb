@@ -75,12 +75,12 @@ ErrorHandler:
         On Error GoTo ErrorHandler
         Dim i As Integer
         Dim index As Short
-        ' Both sides go through CaseId before comparing. If no item matches, -1 is returned and
+        ' Both sides go through CapeId before comparing. If no item matches, -1 is returned and
         ' the selection is left unchanged.
         If IsNothing(mapping) Then
             index = -1
             For i = 0 To List.Items.Count - 1
-                If CaseId(List.List(i)) = CaseId(itemText) Then
+                If CapeId(List.List(i)) = CapeId(itemText) Then
                     index = i
                     Exit For
                 End If

@@ -29,6 +29,7 @@ Imports HYSYS
     Private m_numProps As Integer        'Number of thermo properties
     Private m_ImplementedConsts As Collection  'Implemented Constants
     Private m_parent As ActiveXtension
+    Private m_error As CapeError.CapeErrorCO
 
     Private m_PetroFrac As PetroFrac
 
@@ -406,7 +407,7 @@ vierror:
 
     End Sub
 
-    Public Function AvailableProps() As Object
+    Public Function AvailableProps() As Object Implements ICapeThermoMaterialObject.AvailableProps
         Dim props() As String = ImplementedProps
         Dim n_std_props As Integer = UBound(ImplementedProps) - LBound(ImplementedProps) + 1
         ' The standard list comes first, followed by the extended ids. 40 standard and 3 extended
@@ -2159,7 +2160,7 @@ error_hysys:
 
 #Region "Generic Thermo Manipulation Calls"
 
-    Friend Sub SetCOMThermoModel(ByRef vaporModel As String, ByRef liquidModel As String, ByRef flashModel As String)
+    Friend Sub SetCOMThermoModel(ByRef vaporModel As String, ByRef liquidModel As String, Optional ByRef flashModel As String = "")
 
         getCOTHclient().SetCOMThermoModel(Me, vaporModel, liquidModel, flashModel)
 

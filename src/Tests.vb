@@ -1833,15 +1833,15 @@ lbl_error:
         On Error GoTo lbl_error2
         Dim val As Object
 
-        Select Case CaseId(property_Renamed)
-            Case CaseId("fugacity")
+        Select Case CapeId(property_Renamed)
+            Case CapeId("fugacity")
                 ' These values replace any accuracy the caller passed. fugacity gets 0.004 for
                 ' vapor and 0.4 for liquid. fugacityCoefficient gets 0.0025 for vapor and 0.25 for
                 ' liquid. logFugacityCoefficient gets 0.1.
                 pcAccuracy = 0.004 * IIf(sameId(phase, "Liquid"), 100, 1)
-            Case CaseId("fugacityCoefficient")
+            Case CapeId("fugacityCoefficient")
                 pcAccuracy = 0.0025 * IIf(sameId(phase, "Liquid"), 100, 1)
-            Case CaseId("logFugacityCoefficient")
+            Case CapeId("logFugacityCoefficient")
                 pcAccuracy = 0.1
         End Select
 

@@ -1,0 +1,3 @@
+''' <summary>Petroleum fraction of a material; no member is used yet.</summary>
+Friend Class PetroFrac
+End Class
