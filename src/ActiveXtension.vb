@@ -203,7 +203,7 @@ calcError:
         Select Case CType(param.Specification, ICapeParameterSpec).Type
             Case CapeParamType.CAPE_REAL : param.value = CDbl(value)
             Case CapeParamType.CAPE_INT : param.value = CInt(value)
-            Case CapeParamType.CAPE_BOOLEAN : param.value = IIf(IsNumeric(value), CDbl(value) <> 0, CBool(value))
+            Case CapeParamType.CAPE_BOOLEAN : param.value = If(IsNumeric(value), CDbl(value) <> 0, CBool(value))
             Case Else : param.value = CStr(value)
         End Select
         If Not m_unit.myMonitoring Is Nothing Then
