@@ -9,7 +9,6 @@ Public Class DialogTests
     Private ReadOnly form As frmConfigureUnit
 
     Public Sub New()
-        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion").SetValue("CommonFilesDir", IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Host).Assembly.Location), "files"))
         h.Ext.View()
         form = Field(h.Ext, "m_form")
     End Sub

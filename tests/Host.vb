@@ -5,6 +5,8 @@ Friend Class Host
     Public ReadOnly Ext As New ActiveXtension
 
     Public Sub New(Optional ByVal progId As String = "SampleUnit.Mixer", Optional ByVal connect As Boolean = True)
+        ' The installer's part: COMThermo's files lie under CommonFilesDir.
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion").SetValue("CommonFilesDir", IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Host).Assembly.Location), "files"))
         Case_ = New HYSYS.SimulationCase(New HYSYS.Application, New HYSYS.FluidPackage("Basis-1", "Hydrogen", "Methane", "Benzene", "Toluene", "Biphenyl"))
         Specify(Case_.Flowsheet.Streams.Add("Gas"), 40, 2500, 0.05, 0.45, 0.35, 0.05, 0.15, 0.0)
         Specify(Case_.Flowsheet.Streams.Add("Liquid"), 150, 2600, 0.03, 0.0, 0.0, 0.3, 0.6, 0.1)
