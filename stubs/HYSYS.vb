@@ -202,7 +202,7 @@ Namespace HYSYS
         Public ReadOnly Property Formula As String
         Public ReadOnly Property DipoleMomentValue As Double
         Public ReadOnly Property RadiusOfGyrationValue As Double
-        Friend TcK, PckPa, Vc, Omega, MW, NbpK, RhoLiq, Hf, Cp As Double
+        Friend ReadOnly TcK, PckPa, Vc, Omega, MW, NbpK, RhoLiq, Hf, Cp As Double
         Public ReadOnly CriticalTemperature, CriticalPressure, CriticalVolume, Acentricity, MolecularWeight,
             StdLiquidDensity, HeatOfFormation, NormalBoilingPoint As RealVariable
 
@@ -225,14 +225,15 @@ Namespace HYSYS
             name = row(0) : IDNumber = row(1) : Formula = row(2)
             MW = row(3) : TcK = row(4) : PckPa = row(5) : Vc = row(6) : Omega = row(7) : NbpK = row(8) : RhoLiq = row(9) : Hf = row(10) : Cp = row(11)
             DipoleMomentValue = row(12) : RadiusOfGyrationValue = row(13)
-            CriticalTemperature = New RealVariable("C", Function() TcK - 273.15, Sub(v) TcK = v + 273.15)
-            CriticalPressure = New RealVariable("kPa", Function() PckPa, Sub(v) PckPa = v)
-            CriticalVolume = New RealVariable("m3/kgmole", Function() Vc, Sub(v) Vc = v)
-            Acentricity = New RealVariable("", Function() Omega, Sub(v) Omega = v)
-            MolecularWeight = New RealVariable("", Function() MW, Sub(v) MW = v)
-            StdLiquidDensity = New RealVariable("kg/m3", Function() RhoLiq, Sub(v) RhoLiq = v)
-            HeatOfFormation = New RealVariable("kJ/kgmole", Function() Hf, Sub(v) Hf = v)
-            NormalBoilingPoint = New RealVariable("C", Function() NbpK - 273.15, Sub(v) NbpK = v + 273.15)
+            ' Library component constants are read-only.
+            CriticalTemperature = New RealVariable("C", Function() TcK - 273.15)
+            CriticalPressure = New RealVariable("kPa", Function() PckPa)
+            CriticalVolume = New RealVariable("m3/kgmole", Function() Vc)
+            Acentricity = New RealVariable("", Function() Omega)
+            MolecularWeight = New RealVariable("", Function() MW)
+            StdLiquidDensity = New RealVariable("kg/m3", Function() RhoLiq)
+            HeatOfFormation = New RealVariable("kJ/kgmole", Function() Hf)
+            NormalBoilingPoint = New RealVariable("C", Function() NbpK - 273.15)
         End Sub
         Public ReadOnly Property MolecularWeightValue As Double
             Get
