@@ -119,6 +119,23 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub EnablingLogicalsShowsTheExportableNamesBeforeHysys3()
+        Dim older As New Host
+        older.Case_.Application.Version = 2500
+        older.Ext.View()
+        Dim olderForm As frmConfigureUnit = Field(older.Ext, "m_form")
+        Try
+            olderForm.SSTab1.SelectedIndex = 1
+            olderForm.chkAdjust.CheckState = CheckState.Checked
+            Assert.Equal(1.0, older.Ext.EnableLogicals.Value)
+            Assert.True(olderForm.fgAdjustable.Visible)
+            Assert.Equal("Mixer.PressureDrop", olderForm.fgAdjustable.Rows(0).Cells(1).Value)
+        Finally
+            older.Ext.Terminate()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheThermoTabListsTheModelsAndStoresTheChosenFile()
         form.SSTab1.SelectedIndex = 3
         Assert.Equal(New Object() {"Ideal Gas"}, form.lstVapor.Items.Cast(Of Object).ToArray())
