@@ -125,7 +125,7 @@ error_handler:
             templateFlsw.Streams.Remove("temporalProcStreamCAPEOPEN")
         End If
         Exit Function
-' Any failure records an ECapeUnknownHR error and returns Nothing. Steps after the failure are
+' Any failure records an ECapeUnknownHR error and raises it. Steps after the failure are
 ' skipped, including restoring the fluid package and removing the temporary stream.
 error_handler:
         m_error.setCOError("CreateMaterialObject", "Unexpected error when ", eCapeErrorInterfaceHR_tag.ECapeUnknownHR, 0, "ICapeThermoMaterialTemplate")

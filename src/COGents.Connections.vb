@@ -19,28 +19,26 @@ Partial Friend Module COGents
     ''' keep theirs.
     ''' </summary>
     Sub RDATAOnto(ByRef myConfig As InternalTextVariable, ByRef ActX As ActiveXtension)
-        Dim numPorts As Integer
-        Dim matrix(,) As String = Nothing
-        XMLStringToMatrix(myConfig.Value, numPorts, matrix)
-        For index = 0 To numPorts - 1
-            If Not matrix(PortMatrix_enum.PortMatrixDir, index) Is Nothing Then
-                ActX.Connect(matrix(PortMatrix_enum.PortMatrixDir, index), matrix(PortMatrix_enum.PortMatrixType, index), matrix(PortMatrix_enum.PortMatrixPortName, index), matrix(PortMatrix_enum.PortMatrixFluidName, index))
-            End If
-        Next
+        forEachConfiguredPort(myConfig.Value, AddressOf ActX.Connect)
         postChangeConnections(ActX)
     End Sub
 
     ''' <summary>Disconnects the connected ports that the configuration text lists.</summary>
     Sub disconnectPorts(ByVal xml As String, ByRef ActX As ActiveXtension)
+        forEachConfiguredPort(xml, AddressOf ActX.Disconnect)
+        postChangeConnections(ActX)
+    End Sub
+
+    ''' <summary>Calls portAction(direction, type, port name, fluid) for each port element with a direction.</summary>
+    Private Sub forEachConfiguredPort(ByVal xml As String, ByVal portAction As Action(Of String, String, String, String))
         Dim numPorts As Integer
         Dim matrix(,) As String = Nothing
         XMLStringToMatrix(xml, numPorts, matrix)
         For index = 0 To numPorts - 1
             If Not matrix(PortMatrix_enum.PortMatrixDir, index) Is Nothing Then
-                ActX.Disconnect(matrix(PortMatrix_enum.PortMatrixDir, index), matrix(PortMatrix_enum.PortMatrixType, index), matrix(PortMatrix_enum.PortMatrixPortName, index), matrix(PortMatrix_enum.PortMatrixFluidName, index))
+                portAction(matrix(PortMatrix_enum.PortMatrixDir, index), matrix(PortMatrix_enum.PortMatrixType, index), matrix(PortMatrix_enum.PortMatrixPortName, index), matrix(PortMatrix_enum.PortMatrixFluidName, index))
             End If
         Next
-        postChangeConnections(ActX)
     End Sub
 
 End Module
