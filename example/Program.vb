@@ -1,5 +1,6 @@
 ' The host's part: a case with five components, two feeds and a product stream, the extension
-' installed with the sample unit's ProgID, then the dialog (view) or a solve (solve).
+' installed with the sample unit's ProgID, then the dialog (view), a solve (solve), or a message
+' written to the extension's Notification variable as an automation client would (notify MSG).
 Module Program
     Function Main(ByVal args As String()) As Integer
         Dim app As New HYSYS.Application
@@ -28,6 +29,15 @@ Module Program
             ext.Connect("Inlet", "Material", "Feed2", "Liquid")
             ext.Connect("Outlet", "Material", "Product", "Mixed")
             ext.Execute(False)
+        End If
+        If args.Length > 1 AndAlso args(0) = "notify" Then
+            container.FindVariable("Notification").Variable.Value = args(1)
+            Console.WriteLine("MyConfig: " & container.FindVariable("MyConfig").Variable.Value)
+            For i = 1 To ext.ports_count()
+                Dim port = ext.ports_item(i)
+                Console.WriteLine(CType(port, CAPEOPEN.ICapeIdentification).ComponentName & ": " & If(port.connectedObject Is Nothing, "-", CType(port.connectedObject, CAPEOPEN.ICapeIdentification).ComponentName))
+            Next
+        ElseIf args.Length = 0 OrElse args(0) = "solve" Then
             Dim f = sc.Flowsheet.Streams.Item("Mixed").Fluid
             Console.WriteLine("Mixed: T = {0:F2} C, P = {1:F1} kPa, flow = {2:F4} kgmole/s, vapour fraction = {3:F4}",
                               f.TemperatureValue, f.PressureValue, f.MolarFlow.Value, f.VapourFraction.Value)
