@@ -32,7 +32,7 @@ Friend Class frmVectors
         Dim values As Object = param.value
         fgVector.Rows.Clear()
         For i As Integer = 0 To size - 1
-            fgVector.Rows.Add(i + 1, IIf(i < varLength(values), variantToStrAlways(values(LBound(values) + i)), ""))
+            fgVector.Rows.Add(i + 1, If(i < varLength(values), variantToStrAlways(values(LBound(values) + i)), ""))
         Next
         fgVector.ReadOnly = (mode = CO.CapeParamMode.CAPE_OUTPUT)
         Element.ReadOnly = fgVector.ReadOnly

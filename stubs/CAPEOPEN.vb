@@ -74,7 +74,6 @@ Namespace CAPEOPEN
         Property value As Object
         ReadOnly Property Specification As Object
         ReadOnly Property Mode As CapeParamMode
-        ReadOnly Property ValStatus As CapeValidationStatus
         Function Validate(ByRef message As String) As Boolean
         Sub Reset()
     End Interface

@@ -72,7 +72,7 @@ Namespace HYSYS
             End Get
         End Property
         ''' <summary>The fluid package may be changed only inside the basis environment.</summary>
-        Public Property InBasisEnvironment As Boolean
+        Friend Property InBasisEnvironment As Boolean
         Public Sub EnterPseudoBasisEnvironment()
             InBasisEnvironment = True
         End Sub
@@ -259,13 +259,12 @@ Namespace HYSYS
     Friend Module Units
         Public Const R As Double = 8.314472
         Private ReadOnly Table As New Dictionary(Of String, Double()) From {
-            {"C", {1, 273.15}}, {"K", {1, 0}}, {"F", {5 / 9, 255.372222}},
-            {"kPa", {1000, 0}}, {"Pa", {1, 0}}, {"bar", {100000, 0}},
+            {"C", {1, 273.15}}, {"K", {1, 0}}, {"kPa", {1000, 0}}, {"Pa", {1, 0}},
             {"kJ/kgmole", {1, 0}}, {"J/gmole", {1, 0}}, {"kJ/kg", {1000, 0}}, {"J/kg", {1, 0}},
             {"kJ/kgmole-C", {1, 0}}, {"J/gmole-K", {1, 0}}, {"kJ/kg-C", {1000, 0}}, {"J/kg-K", {1, 0}},
-            {"kgmole/s", {1000, 0}}, {"gmole/s", {1, 0}}, {"kgmole/h", {1000 / 3600.0, 0}}, {"kg/s", {1, 0}}, {"kg/h", {1 / 3600.0, 0}},
-            {"m3/kgmole", {0.001, 0}}, {"m3/gmole", {1, 0}}, {"kgmole/m3", {1000, 0}}, {"gmole/m3", {1, 0}}, {"kg/m3", {1, 0}},
-            {"dyne/cm", {0.001, 0}}, {"N/m", {1, 0}}, {"cP", {0.001, 0}}, {"Pa-s", {1, 0}}, {"W/m-K", {1, 0}}}
+            {"kgmole/s", {1000, 0}}, {"kg/s", {1, 0}},
+            {"m3/kgmole", {0.001, 0}}, {"m3/gmole", {1, 0}}, {"kgmole/m3", {1000, 0}}, {"kg/m3", {1, 0}},
+            {"dyne/cm", {0.001, 0}}, {"cP", {0.001, 0}}, {"Pa-s", {1, 0}}, {"W/m-K", {1, 0}}}
         Public Function Convert(ByVal value As Double, ByVal fromUnit As String, ByVal toUnit As String) As Double
             If String.IsNullOrEmpty(toUnit) OrElse String.IsNullOrEmpty(fromUnit) OrElse toUnit = fromUnit Then Return value
             If Not Table.ContainsKey(fromUnit) OrElse Not Table.ContainsKey(toUnit) Then Throw New ArgumentException("Unknown unit " & toUnit)

@@ -190,11 +190,6 @@ Namespace SampleUnit
                     Return CapeParamMode.CAPE_INPUT
                 End Get
             End Property
-            Public ReadOnly Property ValStatus As CapeValidationStatus Implements ICapeParameter.ValStatus
-                Get
-                    Return If(Validate(""), CapeValidationStatus.CAPE_VALID, CapeValidationStatus.CAPE_INVALID)
-                End Get
-            End Property
             Public Function Validate(ByRef message As String) As Boolean Implements ICapeParameter.Validate
                 message = ""
                 If (Type = CapeParamType.CAPE_REAL Or Type = CapeParamType.CAPE_INT) AndAlso (CDbl(m_value) < m_lower Or CDbl(m_value) > m_upper) Then

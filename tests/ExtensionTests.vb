@@ -10,8 +10,10 @@ Public Class ExtensionTests
 
     <Fact>
     Public Sub AnUnknownProgIDFailsInitializeAndIsTraced()
-        Dim h As Host = Nothing
-        Assert.ThrowsAny(Of Exception)(Sub() h = New Host("No.SuchUnit", False))
+        Dim h As New Host(connect:=False)
+        h.Container.FindVariable("extensionProgID").Variable.Value = "No.SuchUnit"
+        Assert.ThrowsAny(Of Exception)(Sub() h.Ext.Initialize(h.Container, False))
+        Assert.Contains("Error: The CAPE-OPEN unit No.SuchUnit cannot be created", h.Container.TraceLines(0))
     End Sub
 
     <Fact>

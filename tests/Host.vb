@@ -4,7 +4,7 @@ Friend Class Host
     Public ReadOnly Container As HYSYS.ExtnUnitOperationContainer
     Public ReadOnly Ext As New ActiveXtension
 
-    Public Sub New(Optional ByVal progId As String = "SampleUnit.Mixer", Optional ByVal connect As Boolean = True)
+    Public Sub New(Optional ByVal connect As Boolean = True)
         ' The installer's part: COMThermo's files lie under CommonFilesDir.
         Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion").SetValue("CommonFilesDir", IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Host).Assembly.Location), "files"))
         Case_ = New HYSYS.SimulationCase(New HYSYS.Application, New HYSYS.FluidPackage("Basis-1", "Hydrogen", "Methane", "Benzene", "Toluene", "Biphenyl"))
@@ -12,7 +12,7 @@ Friend Class Host
         Specify(Case_.Flowsheet.Streams.Add("Liquid"), 150, 2600, 0.03, 0.0, 0.0, 0.3, 0.6, 0.1)
         Case_.Flowsheet.Streams.Add("Mixed")
         Container = New HYSYS.ExtnUnitOperationContainer(Case_.Flowsheet, {"extensionProgID", "MyConfig", "Notification", "vaporModel", "liquidModel"}, {"EnableLogicals"})
-        Container.FindVariable("extensionProgID").Variable.Value = progId
+        Container.FindVariable("extensionProgID").Variable.Value = "SampleUnit.Mixer"
         Container.Extension = Ext
         Ext.Initialize(Container, False)
         If connect Then
