@@ -1760,12 +1760,12 @@ errHandler:
             returnVals = New Object(UBound(m_compIds)) {}
         Else
             returnVals = cls.GetProp(CType(qual.PropNames, String), CType(qual.phases, String), Nothing, CType(qual.calcType, String), CType(qual.basis, String))
-            ' If the current values cannot be read, the given values are used as the base.
-            If IsNothing(returnVals) Then
-                returnVals = values
-            End If
         End If
 setPropsInAnyWay:
+        ' If the current values cannot be read, a copy of the given values is used as the base.
+        If IsNothing(returnVals) Then
+            returnVals = values.Clone()
+        End If
         For j = LBound(qual.compIds) To UBound(qual.compIds)
             i = 0
             i = findPosition(m_compIds, qual.compIds(j))

@@ -375,7 +375,7 @@ err_exit:
         Dim presentPhases As Object
         Dim retlbls As Boolean
         Dim iPhase As Integer
-        Dim props As Object
+        Dim props() As String
         Dim N As Int32, propN As String, maxP As Object
         Dim phaseForprops As Object, xcare As Boolean
         Dim xCalcWith As Boolean
@@ -570,7 +570,7 @@ lbl_error:
             ByVal props As Object, ByVal phases As Object)
         Dim i As Int16
         Dim phase(0) As String
-        Dim jjj As Object
+        Dim jjj() As String
         Dim nPhases As Object
         Dim calctpe As String
         Dim maxC As Int16

@@ -80,14 +80,15 @@ Module Utils
         Return IsArray(v)
     End Function
 
-    ''' <summary>Appends item; a list that is Nothing becomes a new 0-based array.</summary>
+    ''' <summary>Appends item and keeps the element type; a list that is Nothing becomes a new
+    ''' 0-based array of the item's type.</summary>
     Public Sub addToVariant(ByRef list As Object, ByVal item As Object)
         Dim n As Integer = varLength(list)
-        Dim a(n) As Object
+        Dim a As Array = Array.CreateInstance(If(IsArray(list), list.GetType().GetElementType(), If(IsNothing(item), GetType(Object), item.GetType())), n + 1)
         For i As Integer = 0 To n - 1
-            a(i) = list(LBound(list) + i)
+            a.SetValue(list(LBound(list) + i), i)
         Next
-        a(n) = item
+        a.SetValue(item, n)
         list = a
     End Sub
 

@@ -5,7 +5,8 @@
 Friend Class UtilsHy3
 
     ''' <summary>
-    ''' The named component property of every fluid component, in fluid order, as one vector;
+    ''' The named component property of every fluid component, in fluid order, as one vector, or,
+    ''' with no component named and no array asked for, the mixture's value alone;
     ''' Nothing for a name that has no component variable.
     ''' </summary>
     Public Function getPropertyVector(ByVal fluid As HYSYS.Fluid, ByVal petroPropName As String, ByVal isArray As Boolean, ByVal compIndex As Short) As Object
@@ -25,7 +26,11 @@ Friend Class UtilsHy3
         For i As Integer = 0 To vars.Length - 1
             vars(i) = pick(fluid.Components.Item(i))
         Next
-        Return New HYSYS.RealFlexVariable(unit, vars)
+        Dim vector As New HYSYS.RealFlexVariable(unit, vars)
+        If isArray OrElse compIndex >= 0 Then Return vector
+        ' No component named: the mixture's value, the mole-fraction average of the components' values.
+        Return New HYSYS.RealFlexVariable(unit, Function() If(Not fluid.MolarFractions.IsKnown(0), Nothing,
+            New Double() {Enumerable.Range(0, vars.Length).Sum(Function(i) CDbl(fluid.MolarFractions.GetValues()(i) * vector.GetValues()(i)))}))
     End Function
 
     ''' <summary>

@@ -381,6 +381,9 @@ Namespace HYSYS
         Protected Overridable Sub SetH(ByVal v As Double)
             SetT(v)
         End Sub
+        Protected Overridable Sub SetS(ByVal v As Double)
+            SetT(v)
+        End Sub
         Friend Function Comps() As List(Of Component)
             Return m_fp.Components.Cast(Of Component).ToList()
         End Function
@@ -415,8 +418,8 @@ Namespace HYSYS
         Public ReadOnly Property Pressure As New RealVariable("kPa", Function() P(), Sub(v) SetP(v))
         Public ReadOnly Property MolarEnthalpy As New RealVariable("kJ/kgmole", Function() H(), Sub(v) SetH(v))
         Public ReadOnly Property MassEnthalpy As New RealVariable("kJ/kg", PerMass(Function() H()), Sub(v) SetH(v * Mw()))
-        Public ReadOnly Property MolarEntropy As New RealVariable("kJ/kgmole-C", Function() S())
-        Public ReadOnly Property MassEntropy As New RealVariable("kJ/kg-C", PerMass(Function() S()))
+        Public ReadOnly Property MolarEntropy As New RealVariable("kJ/kgmole-C", Function() S(), Sub(v) SetS(v))
+        Public ReadOnly Property MassEntropy As New RealVariable("kJ/kg-C", PerMass(Function() S()), Sub(v) SetS(v * Mw()))
         Public ReadOnly Property MolarFlow As New RealVariable("kgmole/s", Function() Flow(), Sub(v) SetFlow(v))
         Public ReadOnly Property MassFlow As New RealVariable("kg/s", Function() Flow() * Mw(), Sub(v) SetFlow(v / Mw()))
         Public ReadOnly Property MolarHeatCapacity As New RealVariable("kJ/kgmole-C", Function() If(X() Is Nothing, Double.NaN, Comps().Select(Function(c, i) c.Cp * X()(i)).Sum()))
@@ -431,17 +434,21 @@ Namespace HYSYS
         Public ReadOnly Property ThermalConductivity As New RealVariable("W/m-K", Function() Double.NaN)
         Public ReadOnly Property SurfaceTension As New RealVariable("dyne/cm", Function() Double.NaN)
         Public ReadOnly Property MolarFractions As New RealFlexVariable("", Function() X(), Sub(v) SetX(v))
-        Public ReadOnly Property MassFractions As New RealFlexVariable("", Function() If(Flows(True) Is Nothing, Nothing, Flows(True).Select(Function(m) m / Flows(True).Sum()).ToArray()))
+        Public ReadOnly Property MassFractions As New RealFlexVariable("", Function() If(X() Is Nothing, Nothing, X().Select(Function(f, i) f * MWs()(i) / Mw()).ToArray()),
+            Sub(v)
+                Dim n = v.Select(Function(w, i) w / MWs()(i)).ToArray()
+                SetX(n.Select(Function(f) f / n.Sum()).ToArray())
+            End Sub)
         Public ReadOnly Property MolarFlows As New RealFlexVariable("kgmole/s", Function() Flows(False),
             Sub(v)
                 SetFlow(v.Sum()) : SetX(v.Select(Function(f) f / v.Sum()).ToArray())
             End Sub)
-        Public ReadOnly Property MassFlows As New RealFlexVariable("kg/s", Function() Flows(True))
+        Public ReadOnly Property MassFlows As New RealFlexVariable("kg/s", Function() Flows(True), Sub(v) MolarFlows.SetValues(v.Select(Function(m, i) m / MWs()(i)).ToArray()))
     End Class
 
     Public Class Fluid
         Inherits FluidLikeBase
-        Private m_T, m_P, m_F, m_H, m_V As Double
+        Private m_T, m_P, m_F, m_H, m_S, m_V As Double
         Private m_x() As Double
         Private m_spec As New HashSet(Of String)
         Private m_status As FlashStatus_enum = FlashStatus_enum.fsFlashFailed
@@ -505,7 +512,7 @@ Namespace HYSYS
             Return m_H
         End Function
         Friend Overrides Function S() As Double
-            Return If(m_upToDate, m_phases.Sum(Function(ph) ph.Beta * ph.S()), Double.NaN)
+            Return If(m_upToDate, m_phases.Sum(Function(ph) ph.Beta * ph.S()), m_S)
         End Function
         Friend Overrides Function MolarVol() As Double
             Return If(m_upToDate, m_phases.Sum(Function(ph) ph.Beta * ph.MolarVol()), Double.NaN)
@@ -518,6 +525,9 @@ Namespace HYSYS
         End Sub
         Protected Overrides Sub SetH(ByVal v As Double)
             Specify("H", m_H, v)
+        End Sub
+        Protected Overrides Sub SetS(ByVal v As Double)
+            Specify("S", m_S, v)
         End Sub
         Protected Overrides Sub SetFlow(ByVal v As Double)
             m_F = v
@@ -537,6 +547,7 @@ Namespace HYSYS
             If Not m_spec.Contains("T") Then m_T = Double.NaN
             If Not m_spec.Contains("P") Then m_P = Double.NaN
             If Not m_spec.Contains("H") Then m_H = Double.NaN
+            If Not m_spec.Contains("S") Then m_S = Double.NaN
             If Not m_spec.Contains("V") Then m_V = Double.NaN
             m_phases.Clear()
             m_upToDate = False
@@ -550,7 +561,7 @@ Namespace HYSYS
         End Sub
         Public Function Duplicate() As Fluid
             Dim d As New Fluid(m_fp, name)
-            d.m_T = m_T : d.m_P = m_P : d.m_F = m_F : d.m_H = m_H : d.m_V = m_V
+            d.m_T = m_T : d.m_P = m_P : d.m_F = m_F : d.m_H = m_H : d.m_S = m_S : d.m_V = m_V
             d.m_spec = New HashSet(Of String)(m_spec)
             d.m_x = If(m_x Is Nothing, Nothing, CType(m_x.Clone(), Double()))
             d.m_status = m_status : d.m_upToDate = m_upToDate

@@ -9,6 +9,21 @@ Public Class MaterialTests
         ' flow is kgmole/s in HYSYS and mol/s in CAPE-OPEN
         Assert.Equal(50, mo.GetProp("totalFlow", "Overall", Nothing, "", "mole")(0), 6)
         Assert.Equal(313.15, mo.GetProp("temperature", "Overall", Nothing, "", "")(0), 6)
+        ' On an empty material, in another order than the material's own
+        Dim fresh As ICapeThermoMaterialObject = mo.CreateMaterialObject()
+        fresh.SetProp("fraction", "Overall", New String() {"Toluene", "Benzene", "Methane", "Hydrogen", "Biphenyl"}, "", "mass", New Double() {0.4, 0.3, 0.2, 0.1, 0})
+        Dim mass As Double() = fresh.GetProp("fraction", "Overall", Nothing, "", "mass")
+        Assert.Equal(New Double() {0.1, 0.2, 0.3, 0.4, 0}, mass.Select(Function(f) Math.Round(f, 9)))
+        mo.SetProp("entropy", "Overall", Nothing, "", "mole", New Double() {-50})
+        Assert.Equal(-50, mo.GetProp("entropy", "Overall", Nothing, "", "mole")(0), 6)
+    End Sub
+
+    <Fact>
+    Public Sub MolecularWeightOfTheMixtureIsTheMoleFractionAverage()
+        ' Gas: hydrogen 0.45, methane 0.35, benzene 0.05, toluene 0.15
+        Dim mixture As Double() = mo.GetProp("molecularWeight", "Overall", Nothing, "Mixture", "")
+        Assert.Equal(24.2491, Assert.Single(mixture), 4)
+        Assert.Equal(78.114, mo.GetProp("molecularWeight", "Overall", New String() {"Benzene"}, "Mixture", "")(0), 6)
     End Sub
 
     <Fact>

@@ -30,5 +30,6 @@ Public Class SelfTest
         Dim texts = CloseBoxes(Sub() h.Container.FindVariable("Notification").Variable.Value = "Test")
         Assert.DoesNotContain(texts, Function(t) t.StartsWith("Error while testing the unit."))
         Assert.DoesNotContain(texts, Function(t) t.Contains("Component Constants Test is not located"))
+        Assert.DoesNotContain(texts, Function(t) t.StartsWith("calcprop"))
     End Sub
 End Class
