@@ -382,18 +382,18 @@ calcError:
     'dialog grids and trace
     '-------------------------------------------------------------------------------
     Public Sub FillConnectionsMatrix(ByVal grid As DataGridView)
-        grid.Rows.Clear()
+        If grid.Rows.Count <> ports_count() Then grid.Rows.Clear() Else grid.CancelEdit()
         For i As Integer = 1 To ports_count()
             Dim port As ICapeUnitPort = ports_item(i)
             Dim material As String = ""
             If Not port.connectedObject Is Nothing Then material = CType(port.connectedObject, ICapeIdentification).ComponentName
-            grid.Rows.Add(CType(port, ICapeIdentification).ComponentName, portTypeName(port.portType), COIdentifiers.portDirectionName(port.direction), material)
+            putGridRow(grid, i - 1, CType(port, ICapeIdentification).ComponentName, portTypeName(port.portType), COIdentifiers.portDirectionName(port.direction), material)
         Next
     End Sub
 
     Public Sub FillVariablesMatrix(ByVal grid As DataGridView, ByVal flag As Boolean)
         Dim params As ICapeCollection = m_unit.parameters
-        grid.Rows.Clear()
+        If grid.Rows.Count <> params.Count() Then grid.Rows.Clear() Else grid.CancelEdit()
         For i As Integer = 1 To params.Count()
             Dim param As ICapeParameter = params.Item(i)
             Dim spec As Object = param.Specification
@@ -404,10 +404,16 @@ calcError:
             End If
             value = IIf(type = eCapeParamType.CAPE_ARRAY, "[...]", variantToStrAlways(param.value))
             Dim valid As String = IIf(param.Validate(message), "Valid", message)
-            grid.Rows.Add(CType(param, ICapeIdentification).ComponentName, COIdentifiers.paramTypeName(type),
+            putGridRow(grid, i - 1, CType(param, ICapeIdentification).ComponentName, COIdentifiers.paramTypeName(type),
                           Replace([Enum].GetName(GetType(CapeParamMode), param.Mode), "CAPE_", ""), lower, upper, value, valid)
         Next
         GridChange = False
+    End Sub
+
+    ''' <summary>Writes row index, in place when the grid has it, so that a refill with as many rows
+    ''' keeps the current cell where it was.</summary>
+    Private Shared Sub putGridRow(ByVal grid As DataGridView, ByVal index As Integer, ByVal ParamArray values() As Object)
+        If index < grid.Rows.Count Then grid.Rows(index).SetValues(values) Else grid.Rows.Add(values)
     End Sub
 
     ''' <summary>Each parameter beside the name under which HYSYS logical operations reach it.</summary>

@@ -232,10 +232,11 @@ notText:
         End Select
     End Sub
 
-    ''' <summary>A character typed on a grid goes to the end of the combo's text.</summary>
+    ''' <summary>A character typed on a grid starts a new entry: the combo's text becomes that
+    ''' character, and the keys that follow go to the combo and add to it.</summary>
     Public Sub forwardKeyAscii(ByVal ch As Char, ByVal target As ComboBox)
         If Char.IsControl(ch) Then Exit Sub
-        target.Text = target.Text & ch
+        target.Text = ch
         target.Focus()
         target.SelectionStart = Len(target.Text)
     End Sub

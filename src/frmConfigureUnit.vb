@@ -421,7 +421,9 @@ ShowUnitSocketError:
     End Function
 
     Private Sub fgVariables_keyDownRedirection(eventsender As Object, eventargs As System.Windows.Forms.KeyEventArgs) Handles fgVariables.KeyDown
-        fgVariables_KeyDownEvent(eventsender, eventargs)
+        ' A key that starts editing reaches the handlers through the editing control (Mono hands it
+        ' on there as well as raising it here), so it is handled once.
+        If fgVariables.CurrentCell Is Nothing OrElse Not fgVariables.CurrentCell.KeyEntersEditMode(eventargs) Then fgVariables_KeyDownEvent(eventsender, eventargs)
     End Sub
 
     Private Sub fgVariables_KeyDownEvent(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles fgVariablesEntry.KeyDown

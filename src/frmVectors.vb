@@ -2,7 +2,8 @@ Imports CO = CAPEOPEN
 
 ''' <summary>
 ''' Edits the elements of an array parameter in a grid. OK writes the vector back to the
-''' parameter; a user close hides the form, and only kill_Renamed lets it really close.
+''' parameter. OK and Cancel end a modal showing (the owner is enabled again); a user close hides
+''' a modeless one; only kill_Renamed lets the form really close.
 ''' </summary>
 Friend Class frmVectors
     Inherits System.Windows.Forms.Form
@@ -49,6 +50,7 @@ Friend Class frmVectors
             m_param.value = values
             m_changed = True
         End If
+        Me.DialogResult = DialogResult.OK
         Me.Hide()
     End Sub
 
@@ -62,7 +64,7 @@ Friend Class frmVectors
     End Sub
 
     Private Sub frmVectors_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
-        If e.CloseReason = CloseReason.UserClosing And Not zombie Then
+        If e.CloseReason = CloseReason.UserClosing And Not zombie And Not Modal Then
             e.Cancel = True
             Me.Hide()
         End If

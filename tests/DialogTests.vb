@@ -66,6 +66,12 @@ Public Class DialogTests
         Assert.Equal(1500.0, h.Ext.getParamByName("PressureDrop").value)
         Type_("abc")
         Assert.Equal(1500.0, h.Ext.getParamByName("PressureDrop").value)
+        ' A key typed on a cell starts a new entry over the value shown, and Enter moves down a row.
+        SelectVariable(1)
+        Handler("fgVariables_KeyPressEvent", New KeyPressEventArgs("5"c))
+        Handler("cboEntries_KeyPress", New KeyPressEventArgs(ChrW(13)))
+        Assert.Equal(5, h.Ext.getParamByName("Stages").value)
+        Assert.Equal(2, form.fgVariables.CurrentCell.RowIndex)
         SelectVariable(2)
         Type_("False")
         Assert.Equal(False, h.Ext.getParamByName("Adiabatic").value)
@@ -85,15 +91,25 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub TheVectorFormEditsOneElement()
-        Dim vectors As New frmVectors
-        Dim param = h.Ext.getParamByName("Efficiencies")
-        vectors.Display(param, Utils.FormShowStyle.Modeless, 3, param.Mode)
-        vectors.fgVector.Rows(1).Cells(1).Value = "0.5"
-        vectors.cmdOK.PerformClick()
-        Assert.Equal(New Double() {1, 0.5, 1}, param.value)
+    Public Sub TheVectorFormEditsOneElementAndLeavesTheDialogUsable()
+        Dim vectors As frmVectors = Field(form, "vectFrm")
+        Dim ok As New Timer With {.Interval = 50}, shown As Integer = 0
+        AddHandler ok.Tick, Sub()
+                                If Not vectors.Visible Then Exit Sub
+                                shown += 1
+                                vectors.fgVector.Rows(1).Cells(1).Value = "0.5"
+                                vectors.cmdOK.PerformClick()
+                            End Sub
+        SelectVariable(4)
+        ok.Start()
+        ' A typed key opens it once: Mono raises the key on the editing control, then on the grid.
+        Handler("fgVariables_KeyDownEvent", New KeyEventArgs(Keys.X))
+        Handler("fgVariables_keyDownRedirection", New KeyEventArgs(Keys.X))
+        ok.Stop()
+        Assert.Equal(1, shown)
+        Assert.Equal(New Double() {1, 0.5, 1}, h.Ext.getParamByName("Efficiencies").value)
         Assert.True(vectors.somethingChanged)
-        vectors.kill_Renamed()
+        Assert.True(form.Enabled)
     End Sub
 
     <Fact>
