@@ -96,15 +96,16 @@ Module Utils
         If contains(list, item) Then removeFromVariant(list, item)
     End Sub
 
-    ''' <summary>Removes the first occurrence of item; an absent item raises error 9.</summary>
+    ''' <summary>Removes the first occurrence of item and keeps the element type, as addToVariant
+    ''' does; an absent item raises error 9.</summary>
     Public Sub removeFromVariant(ByRef list As Object, ByVal item As Object)
         Dim pos As Integer = findPosition(list, item)
         If pos < 0 Then Err.Raise(9, "removeFromVariant", "Item not in the list")
-        Dim a As New List(Of Object)
+        Dim a As Array = Array.CreateInstance(list.GetType().GetElementType(), varLength(list) - 1), k As Integer = 0
         For i As Integer = LBound(list) To UBound(list)
-            If i <> pos Then a.Add(list(i))
+            If i <> pos Then a.SetValue(list(i), k) : k += 1
         Next
-        list = a.ToArray()
+        list = a
     End Sub
 
     ''' <summary>The index of item, or -1. Strings compare without case.</summary>

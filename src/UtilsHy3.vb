@@ -29,8 +29,11 @@ Friend Class UtilsHy3
         Dim vector As New HYSYS.RealFlexVariable(unit, vars)
         If isArray OrElse compIndex >= 0 Then Return vector
         ' No component named: the mixture's value, the mole-fraction average of the components' values.
-        Return New HYSYS.RealFlexVariable(unit, Function() If(Not fluid.MolarFractions.IsKnown(0), Nothing,
-            New Double() {Enumerable.Range(0, vars.Length).Sum(Function(i) CDbl(fluid.MolarFractions.GetValues()(i) * vector.GetValues()(i)))}))
+        Return New HYSYS.RealFlexVariable(unit, Function()
+                                                    If Not fluid.MolarFractions.IsKnown(0) Then Return Nothing
+                                                    Dim x As Double() = fluid.MolarFractions.GetValues(), values As Double() = vector.GetValues()
+                                                    Return New Double() {x.Zip(values, Function(f, v) f * v).Sum()}
+                                                End Function)
     End Function
 
     ''' <summary>
