@@ -125,9 +125,15 @@ error_handler:
             templateFlsw.Streams.Remove("temporalProcStreamCAPEOPEN")
         End If
         Exit Function
-' Any failure records an ECapeUnknownHR error and raises it. Steps after the failure are
-' skipped, including restoring the fluid package and removing the temporary stream.
+' Any failure restores the fluid package and removes the temporary stream where this call
+' changed them, then records an ECapeUnknownHR error and raises it.
 error_handler:
+        If Not oldFluidPackage Is Nothing Then
+            m_hyCase.EnterPseudoBasisEnvironment()
+            templateFlsw.FluidPackage = oldFluidPackage
+            m_hyCase.ExitPseudoEnvironment()
+        End If
+        If streamRemove Then templateFlsw.Streams.Remove("temporalProcStreamCAPEOPEN")
         m_error.setCOError("CreateMaterialObject", "Unexpected error when ", eCapeErrorInterfaceHR_tag.ECapeUnknownHR, 0, "ICapeThermoMaterialTemplate")
     End Function
 

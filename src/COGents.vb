@@ -100,10 +100,10 @@ Partial Friend Module COGents
                     porttype = "NotSup"
             End Select
 
-            CreatePortRow = "portName=""" & portName & """"
+            CreatePortRow = "portName=""" & System.Security.SecurityElement.Escape(portName) & """"
             CreatePortRow = CreatePortRow & " direction=""" & dir & """"
             CreatePortRow = CreatePortRow & " portType=""" & porttype & """"
-            CreatePortRow = CreatePortRow & " nameOfFluid=""" & fluidName & """"
+            CreatePortRow = CreatePortRow & " nameOfFluid=""" & System.Security.SecurityElement.Escape(fluidName) & """"
 
         End If
 

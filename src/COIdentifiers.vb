@@ -540,8 +540,8 @@ Module COIdentifiers
     Public Function propQualifToStrAlways(ByRef pq As PropQualif) As String
         On Error GoTo propNameToStrErr
         Dim prStr As String = Utils.variantToStrAlways(pq.PropNames, Nothing, False)
-        ' The output has the shape "{names,phases,compIds,...,calcType}". The basis text is
-        ' written only when the property name is volume.
+        ' The output has the shape "{names,phases,compIds,basis,calcType}". The basis text is
+        ' written only for the properties that have a basis.
         propQualifToStrAlways = "{" & Utils.variantToStrAlways(pq.PropNames, Nothing, False) & ","
         propQualifToStrAlways &= Utils.variantToStrAlways(pq.phases, Nothing, False) & ","
         propQualifToStrAlways &= Utils.variantToStrAlways(pq.compIds, Nothing, False) & ","
@@ -550,6 +550,7 @@ Module COIdentifiers
             CapeId(PpEXCESSHELMHOLTZFREEENERGY), CapeId("excessEnergy"),
             CapeId(PpEXCESSVOLUME), CapeId(PpFLOW), CapeId(PpFRACTION), CapeId(PpGIBBSFREEENERGY), CapeId(PpHEATCAPACITY), CapeId(PpHEATCAPACITYCV),
             CapeId(PpHELMHOLTZFREEENERGY), CapeId(PpPHASEFRACTION), CapeId(PpTOTALFLOW)
+                propQualifToStrAlways &= Utils.variantToStrAlways(pq.basis, Nothing, False) & ","
             Case CapeId(PpVOLUME) : propQualifToStrAlways &= Utils.variantToStrAlways(pq.basis, Nothing, False) & ","
             Case Else : propQualifToStrAlways &= ","
         End Select

@@ -160,7 +160,7 @@ LError:
                     ' it would be missed.
                     Exit For
                 ElseIf childDom.nodeName = "FlashSettings" Then
-                    For n = 0 To childDom.childNodes.length
+                    For n = 0 To childDom.childNodes.length - 1
                         m = childDom.childNodes.item(n)
                         If m.nodeName = "FlashFamily" Then
                             XMLMatrix(2, i) = m.getAttribute("NAME")
@@ -272,11 +272,11 @@ LError:
         'COphase can be "Vapor or Liquid" (HYPropPkg) or "Vapor/Vapour or Liquid" (HYthermo).
         If sameId(COphase, "Vapor") Then
             ' COphase is ByRef, so the caller's variable is also changed to "Vapour".
-            COphase = "Vapour"   'the correct XML entry is with the ''u'
+            COphase = "Vapour"   'the usual XML entry is with the ''u'; readXMLfile also takes "Vapor"
         End If
         ' LoadXML must have run first. When no column matches, the result is an empty string.
         For i = 0 To UBound(XMLMatrix, 2)
-            If sameId(COphase, XMLMatrix(1, i)) Then
+            If sameId(COphase, XMLMatrix(1, i)) Or sameId(COphase, "Vapour") And sameId(XMLMatrix(1, i), "Vapor") Then
                 If sameId(model, XMLMatrix(2, i)) Then
                     COTHmodel2filename = XMLMatrix(0, i)
                     Exit For

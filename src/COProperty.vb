@@ -167,7 +167,7 @@ Friend Class COProperty
                     checkValues = False
                 End If
                 If (VarType(values) = 8197) Then
-                    checkValues = (LBound(values, 1) = i And UBound(values, 1) = i2)
+                    checkValues = checkValues And (LBound(values, 1) = i And UBound(values, 1) = i2)
                 Else
                     checkValues = False
                 End If
@@ -299,7 +299,9 @@ Friend Class COProperty
         'apply phase-specific multiplier
         If COIdentifiers.sameId(q.PropNames, "phaseFraction") Then
             If q.isSetting Then
-                If COIdentifiers.sameId(q.phases, "Liquid") Or COIdentifiers.sameId(q.phases, "Liquid2") Then
+                ' Liquid2 goes through the vapour fraction, so it is set as its complement. Liquid
+                ' has its own liquid fraction.
+                If COIdentifiers.sameId(q.phases, "Liquid2") Then
                     mult = -1
                     Add = 1
                     Exit Sub
@@ -318,14 +320,14 @@ Friend Class COProperty
                 End If
             Else
                 ' When reading and the flash status is 0, the identity factors are used and
-                ' postHY2CO does the scaling. Otherwise Liquid and Liquid2 read as 1 - HY
-                ' value, so 0.25 becomes 0.75.
+                ' postHY2CO does the scaling. Otherwise Liquid2, read from the vapour fraction,
+                ' reads as 1 - HY value, so 0.25 becomes 0.75.
                 If hyphase.fluid.FlashStatus() = 0 Then
                     mult = 1
                     Add = 0
                     Exit Sub
                 End If
-                If COIdentifiers.sameId(q.phases, "Liquid") Or COIdentifiers.sameId(q.phases, "Liquid2") Then
+                If COIdentifiers.sameId(q.phases, "Liquid2") Then
                     mult = -1
                     Add = 1
                 End If
@@ -609,9 +611,11 @@ crash:
         hyphase.container.WaitForTurn()
 
         Exit Function
-' Any error shows a popup and returns Nothing.
+' Any error shows a popup and is raised again to the caller.
 unexpected:
+        Dim number As Integer = Err.Number, description As String = Err.Description
         Utils.popUpError(0, "crash getUtilityVariable", Nothing)
+        Err.Raise(number, "getUtilityVariable", description)
     End Function
 
     'begin-code to DEPRECATE
@@ -653,7 +657,7 @@ unexpected:
                     ' Raises error 201 before any variable is looked up, so a Solid phase
                     ' fraction can never be written.
                     If (q.isSetting And COIdentifiers.sameId(q.phases, "Solid")) Then
-                        Err.Raise(201, "Error, Solid Phase Fraction cannot be set.")
+                        Err.Raise(201, , "Error, Solid Phase Fraction cannot be set.")
                     End If
                     getHyVariable = Nothing
                     ' The phase molar flow is used only when reading a real phase with a
@@ -700,7 +704,7 @@ unexpected:
                     Else : getHyVariable = fluidPhase.MassFlows
                     End If
                 Case Else
-                    Err.Raise(201, "ERROR_PROPERTYNOTSUPPORTEDPlease contact support@vendor.example. ")
+                    Err.Raise(201, , "ERROR_PROPERTYNOTSUPPORTEDPlease contact support@vendor.example. ")
             End Select
         End If
     End Function
@@ -720,20 +724,20 @@ unexpected:
                 If isMole Then
                     result = fluidPhase.MolarEnthalpy.getValue("J/gmole") - temp * fluidPhase.MolarEntropy.getValue("J/gmole-K")
                 Else
-                    'HYSYS units for energy are expressed in kgmole. We need to convert them to kg.
-                    result = fluidPhase.MolarEnthalpy.getValue("J/kg") - temp * fluidPhase.MolarEntropy.getValue("J/kg-K")
+                    'HYSYS molar variables are expressed in kgmole; the mass variables give J/kg.
+                    result = fluidPhase.MassEnthalpy.getValue("J/kg") - temp * fluidPhase.MassEntropy.getValue("J/kg-K")
                 End If
             Case COIdentifiers.CapeId("energy")
-                ' Internal energy is taken as H - R T (Z - 1). For mass basis, J/gmole divided
+                ' Internal energy is taken as H - P V = H - Z R T. For mass basis, J/gmole divided
                 ' by molecular weight and times 1000 gives J/kg: 1000 J/gmole at MW 18 gives
                 ' about 55556.
-                result = fluidPhase.MolarEnthalpy.getValue("J/gmole") - 8.314472 * fluidPhase.Temperature.getValue("K") * (fluidPhase.Compressibility - 1)
+                result = fluidPhase.MolarEnthalpy.getValue("J/gmole") - 8.314472 * fluidPhase.Temperature.getValue("K") * fluidPhase.Compressibility
                 If (Not isMole) Then result = (result / fluidPhase.MolecularWeightValue) * 1000
             Case COIdentifiers.CapeId("HelmholtzfreeEnergy")
-                ' Helmholtz energy is taken as H - T (S + R (Z - 1)), with the same mass
+                ' Helmholtz energy is taken as U - T S = H - T (S + R Z), with the same mass
                 ' conversion as internal energy.
                 result = fluidPhase.MolarEnthalpy.getValue("J/gmole") - fluidPhase.Temperature.getValue("K") * (fluidPhase.MolarEntropy.getValue("J/gmole-K") + _
-                                         8.314472 * (fluidPhase.Compressibility - 1))
+                                         8.314472 * fluidPhase.Compressibility)
                 If (Not isMole) Then result = (result / fluidPhase.MolecularWeightValue) * 1000
         End Select
         getValueSpecialProps = result

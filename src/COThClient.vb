@@ -189,8 +189,8 @@ Public Class COThClient
         If Me.modelIsValid(Me.m_vaporModel) Then Call ncOTHComps.SetPropModelCreatePropObjects(Me.m_vaporModel, ThPropertyManagerLib.tagPhasePropEnum.xpVaporPhase)
 
         ' Unlike the liquid and vapour models, the flash model is a bare name and the models
-        ' folder is prefixed here.
-        Call ncOTHComps.SetPropModelCreatePropObjects(COMTh2Hy.COTHpath & "models\" & Me.m_flashModel, ThPropertyManagerLib.tagPhasePropEnum.xpVaporPhase)
+        ' folder is prefixed here. Like them, it is loaded only when one is chosen.
+        If Me.modelIsValid(Me.m_flashModel) Then Call ncOTHComps.SetPropModelCreatePropObjects(COMTh2Hy.COTHpath & "models\" & Me.m_flashModel, ThPropertyManagerLib.tagPhasePropEnum.xpVaporPhase)
 
         m_COTHIPM = New COTHIPManager
 

@@ -83,7 +83,15 @@ Friend Class ExtnMaterialClass
         Set(ByVal Value As Integer)
             m_numPhases = Value
             ' Resizes the value table to the new phase count and keeps the current property count.
-            ReDim Preserve m_PropsValues(upBoundVar(m_numPhases), upBoundVar(m_numProps))
+            ' ReDim Preserve changes only the last dimension, so the kept rows are copied over.
+            Dim oldValues(,) As Object = m_PropsValues
+            Dim i As Integer, j As Integer
+            ReDim m_PropsValues(upBoundVar(m_numPhases), upBoundVar(m_numProps))
+            For i = 0 To Math.Min(UBound(oldValues, 1), UBound(m_PropsValues, 1))
+                For j = 0 To UBound(m_PropsValues, 2)
+                    m_PropsValues(i, j) = oldValues(i, j)
+                Next
+            Next
         End Set
     End Property
 
@@ -150,7 +158,7 @@ Friend Class ExtnMaterialClass
                 If lngLowerBound = 0 Then
                     m_PropsNames(i) = Value(i)
                 Else
-                    m_PropsNames(i) = Value(i - 1)
+                    m_PropsNames(i - 1) = Value(i)
                 End If
             Next
         End Set
@@ -227,17 +235,18 @@ Friend Class ExtnMaterialClass
             ' The result has one row per requested property and one column per requested
             ' component. For example, props 0..1 and compIds 0..2 give a 2 x 3 array.
             ReDim returnArray(propsUB, compUB)
-            n = compLB
             m = propsLB
-            FoundProp = False
-            FoundComp = False
             For i = propsLB To propsUB
+                ' Each property starts its row at the first column and is looked up afresh.
+                n = compLB
+                FoundProp = False
                 ' A constant name's position in pureCompConstantNames is also the row of
                 ' pureCompConstants that holds its values. The two must stay aligned.
                 For aPhasePosition = LBound(pureCompConstantNames) To UBound(pureCompConstantNames)
                     If props(i) = pureCompConstantNames(aPhasePosition) Then
                         FoundProp = True
                         For aCompPosition = compLB To compUB
+                            FoundComp = False
                             For j = LBound(pureCompConstants, 2) To UBound(pureCompConstants, 2)
                                 ' Row 0 of pureCompConstants holds the component IDs, and each
                                 ' column is one component.

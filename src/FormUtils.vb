@@ -24,13 +24,14 @@ Module FormUtils
     End Sub
 
     Private Sub EditCopy(ByRef grid As DataGridView)
-        ' When there is no current cell or it has no value, the clipboard is left unchanged.
+        ' When there is no current cell or it has no value, the clipboard is left unchanged. An
+        ' empty value leaves it cleared, since the clipboard takes no empty text.
         If Not (grid.CurrentCell Is Nothing) AndAlso Not (grid.CurrentCell.Value Is Nothing) Then
             ' Clear our buffer
             My.Computer.Clipboard.Clear()
             ' Copy the selected text to the Clipboard 
             Dim text As String = grid.CurrentCell.Value.ToString()
-            My.Computer.Clipboard.SetText(text)
+            If text.Length > 0 Then My.Computer.Clipboard.SetText(text)
         End If
     End Sub
 
@@ -94,6 +95,7 @@ ErrorHandler:
         If index <> -1 Then List.SelectedIndex = index
         Exit Function
 ErrorHandler:
+        selectListBox = -1
         popUpError(100, "selectListBox")
         Exit Function
     End Function

@@ -158,8 +158,8 @@ Imports HYSYS
 
     Public Property ComponentName() As String Implements ICapeIdentification.ComponentName
         Get
-            ' The getter reads the fluid's name, not m_name, which is what the setter writes.
-            ComponentName = m_fluid.name
+            ' m_name starts as the fluid's name and the setter writes it.
+            ComponentName = m_name
         End Get
         Set(ByVal Value As String)
             m_name = Value
@@ -596,7 +596,7 @@ propName_HR:
 
 NoImplHandler:
         errDesc = "Property " + propName + " has not been yet implemented"
-        setCOError(CALC_EQUILIBRIUM, errDesc, eCapeErrorInterfaceHR_tag.ECapeNoImplHR)
+        setCOError(m_methodName, errDesc, eCapeErrorInterfaceHR_tag.ECapeNoImplHR)
 
         Exit Sub
 
@@ -829,7 +829,7 @@ errHandler:
 
             Dim hyComp As HYSYS.Component() ' the big array filled with the components, if formally correct
             Dim outProp As Object
-            ' Every id must match a fluid component. Otherwise nothing is returned and argument 3
+            ' Every id must match a fluid component. Otherwise nothing is returned and argument 2
             ' is reported.
             If checkCompIds(compIds, hyComp) Then
                 For i = 0 To n_props - 1
@@ -872,7 +872,7 @@ errHandler:
 
 NumError:
         On Error GoTo 0
-        m_error.setArgumentPosition(3)
+        m_error.setArgumentPosition(2)
         errDesc = "Some of the components are not valid"
         setCOError(m_methodName, errDesc, eCapeErrorInterfaceHR_tag.ECapeInvalidArgumentHR)
 
@@ -1762,9 +1762,10 @@ errHandler:
             returnVals = cls.GetProp(CType(qual.PropNames, String), CType(qual.phases, String), Nothing, CType(qual.calcType, String), CType(qual.basis, String))
         End If
 setPropsInAnyWay:
-        ' If the current values cannot be read, a copy of the given values is used as the base.
+        ' If the current values cannot be read, the base has one empty slot per fluid component,
+        ' as when every component is being set.
         If IsNothing(returnVals) Then
-            returnVals = values.Clone()
+            returnVals = New Object(UBound(m_compIds)) {}
         End If
         For j = LBound(qual.compIds) To UBound(qual.compIds)
             i = 0
@@ -1957,7 +1958,7 @@ PropIsNotSet:
 NoImplHandler:
         On Error GoTo 0
         errDesc = "Property " + propQual.PropNames + " has not been yet implemented"
-        setCOError(CALC_EQUILIBRIUM, errDesc, eCapeErrorInterfaceHR_tag.ECapeNoImplHR)
+        setCOError(m_methodName, errDesc, eCapeErrorInterfaceHR_tag.ECapeNoImplHR)
 
         Exit Sub
 passValues_HR:
@@ -2095,9 +2096,10 @@ errorhandler:
             End If
         End If
 error_hysys:
-        ' Every normal path exits before this label, so it is reached only on a runtime error, and
-        ' values may then be partly converted.
+        ' Every normal path exits before this label, so it is reached only on a runtime error,
+        ' which is shown and raised again so that no partly converted values are used.
         MsgBox("Error in handleConversions.")
+        forwardError("")
     End Function
     '   Force a flash before buying something depending on its value... and get the values
     Private Function flashQuery(ByRef q As PropQualif) As Boolean

@@ -345,7 +345,7 @@ err_exit:
         For i = UBound(m_supportedProps) To LBound(m_supportedProps) Step -1
             If g_testingAspen Then
                 If InStr(1, m_supportedProps(i), "activityCoefficient.D", CompareMethod.Text) > 0 Or _
-                        InStr(1, m_supportedProps(i), "thermalConductivity", CompareMethod.Text) = 30 Or _
+                        InStr(1, m_supportedProps(i), "thermalConductivity", CompareMethod.Text) > 0 Or _
                         hasAsRootProperty(m_supportedProps(i), "density") And _
                         Not sameId(m_supportedProps(i), "density") Then
                     addToVariant(excludedlist, m_supportedProps(i))
@@ -1280,9 +1280,10 @@ lbl_error:
                 matobj.CalcProp(presProps, prozes, getCalctype(prop))
                 op0 = GetPropAuto(matobj, prop, Nothing)
                 ' If the root property cannot be read, its derivative is skipped rather than
-                ' reported as wrong.
+                ' reported as wrong, once the original value is restored.
                 If IsNothing(op0) Then
                     popUpError(100, "prop " & prop & " failed when trying to test " & propName)
+                    SetPropAuto(matobj, npro, x, Nothing)
                     GoTo nxtProp
                 End If
                 SetPropAuto(matobj, npro, x * 1.0005, Nothing)
@@ -1585,7 +1586,7 @@ lbl_exit:
 
         failedGetComponentConstant = mo.GetComponentConstant(props, comps)
 
-        MsgBox("props :" & props & ",comps" & comps & "should have failed")
+        MsgBox("props :" & variantToStrAlways(props) & ",comps" & variantToStrAlways(comps) & "should have failed")
         Exit Function
 lbl_exit:
         showCOerror(mo)
@@ -2225,6 +2226,7 @@ err_exit:
                     getCurrentDLLPath())
         Exit Sub
 lbl_exit:
+        FileClose(f)
         popUpError(100, "UNEXPECTED_ERROR in testComponentConstants")
     End Sub
 

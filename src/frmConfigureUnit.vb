@@ -151,7 +151,7 @@ Friend Class frmConfigureUnit
                 End Select
                 If cboEntries.Text <> vbNullString Then
                     aVar = cboEntries.Text
-                    FormUtils.putTextToGrid(fgVariables, rowfgVariables, colfgConnections, aVar)
+                    FormUtils.putTextToGrid(fgVariables, rowfgVariables, colfgVariables, aVar)
                     parent_Renamed.PutVariableValue(var, aVar)
                     parent_Renamed.GridChange = True
                     parent_Renamed.FillVariablesMatrix(fgVariables, True)

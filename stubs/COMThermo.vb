@@ -63,10 +63,8 @@ Namespace ThPropertyManagerLib
                 Return m_registry
             End Get
         End Property
-        ''' <summary>Reads the model file's property list and registers its names. A folder path,
-        ''' with no file name after its last separator, creates no model.</summary>
+        ''' <summary>Reads the model file's property list and registers its names.</summary>
         Public Sub SetPropModelCreatePropObjects(ByVal modelFile As String, ByVal phase As tagPhasePropEnum) Implements IThermoPropertyManager1.SetPropModelCreatePropObjects
-            If modelFile.EndsWith("\") OrElse modelFile.EndsWith("/") Then Exit Sub
             Dim doc As New Xml.XmlDocument
             doc.Load(modelFile)
             Dim props As New List(Of String)

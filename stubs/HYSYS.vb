@@ -284,6 +284,9 @@ Namespace HYSYS
         Public Shared Operator -(ByVal v As RealVariable, ByVal d As Double) As Double
             Return v.Value - d
         End Operator
+        Public Shared Operator *(ByVal d As Double, ByVal v As RealVariable) As Double
+            Return d * v.Value
+        End Operator
         Public ReadOnly Property IsKnown As Boolean
             Get
                 Return Not Double.IsNaN(m_get())

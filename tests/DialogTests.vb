@@ -48,6 +48,9 @@ Public Class DialogTests
         Assert.Equal("", form.fgConnections.Rows(2).Cells(3).Value)
         Assert.Null(h.Ext.ports_item(3).connectedObject)
         ClickConnection(2)
+        ' Copying the emptied cell leaves the clipboard empty.
+        Handler("fgConnections_KeyDownEvent", New KeyEventArgs(Keys.C Or Keys.Control))
+        Assert.False(Clipboard.ContainsText())
         Type_("Mixed")
         Assert.Equal("Mixed", form.fgConnections.Rows(2).Cells(3).Value)
         Assert.NotNull(h.Ext.ports_item(3).connectedObject)
@@ -158,5 +161,8 @@ Public Class DialogTests
         Assert.Equal(New Object() {"Ideal Solution"}, form.lstLiquid.Items.Cast(Of Object).ToArray())
         form.lstLiquid.SelectedIndex = 0
         Assert.EndsWith("idealsolution_liquid.xml", h.Ext.liquidModel)
+        ' The vapour model's file spells its phase "Vapor".
+        form.lstVapor.SelectedIndex = 0
+        Assert.EndsWith("idealgas_vapour.xml", h.Ext.vaporModel)
     End Sub
 End Class

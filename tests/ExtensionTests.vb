@@ -65,5 +65,12 @@ Public Class ExtensionTests
         Assert.Equal(2, mo.GetNumComponents())
         Assert.Equal(0, sub_.Streams.Count)
         Assert.Equal("Basis-1", h.Case_.Flowsheet.FluidPackage.name)
+        ' Once no flowsheet uses the package, the root flowsheet lends it, and gets its own back
+        ' when the material cannot be made.
+        Dim template As ICapeThermoMaterialTemplate = h.Ext.CreateMaterialTemplate("Light")
+        h.Case_.Flowsheet.Flowsheets.Remove(sub_)
+        h.Case_.Flowsheet.Streams.Add("temporalProcStreamCAPEOPEN")
+        Host.COError(template, Sub() template.CreateMaterialObject())
+        Assert.Equal("Basis-1", h.Case_.Flowsheet.FluidPackage.name)
     End Sub
 End Class

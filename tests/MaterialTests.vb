@@ -14,6 +14,9 @@ Public Class MaterialTests
         fresh.SetProp("fraction", "Overall", New String() {"Toluene", "Benzene", "Methane", "Hydrogen", "Biphenyl"}, "", "mass", New Double() {0.4, 0.3, 0.2, 0.1, 0})
         Dim mass As Double() = fresh.GetProp("fraction", "Overall", Nothing, "", "mass")
         Assert.Equal(New Double() {0.1, 0.2, 0.3, 0.4, 0}, mass.Select(Function(f) Math.Round(f, 9)))
+        fresh = mo.CreateMaterialObject()
+        fresh.SetProp("fraction", "Overall", New String() {"Toluene", "Benzene"}, "", "mole", New Double() {0.6, 0.4})
+        Assert.Equal(New Double() {0, 0, 0.4, 0.6, 0}, fresh.GetProp("fraction", "Overall", Nothing, "", "mole"))
         mo.SetProp("entropy", "Overall", Nothing, "", "mole", New Double() {-50})
         Assert.Equal(-50, mo.GetProp("entropy", "Overall", Nothing, "", "mole")(0), 6)
     End Sub
@@ -36,6 +39,10 @@ Public Class MaterialTests
         Assert.InRange(v, 0.01, 0.99)
         Assert.Equal(1, v + l, 9)
         Assert.Equal(New Object() {"Vapor", "Liquid"}, mo.PhaseIds)
+        mo.SetProp("phaseFraction", "Liquid", Nothing, "", "mole", New Double() {0.3})
+        Assert.Equal(0.3, mo.GetProp("phaseFraction", "Liquid", Nothing, "", "mole")(0), 9)
+        mo.CalcEquilibrium("PVF", Nothing)
+        Assert.Equal(0.3, mo.GetProp("phaseFraction", "Liquid", Nothing, "", "mole")(0), 6)
     End Sub
 
     <Fact>
@@ -70,7 +77,7 @@ Public Class MaterialTests
         Host.COError(mo, Sub() mo.GetProp("pressure", "Overall", Nothing, "Average", ""))
         Assert.Equal(4, CType(mo, ECapeBadArgument).position)
         Host.COError(mo, Sub() mo.GetComponentConstant(New String() {"molecularWeight"}, New String() {"Water"}))
-        Assert.Equal(3, CType(mo, ECapeBadArgument).position)
+        Assert.Equal(2, CType(mo, ECapeBadArgument).position)
         e = Host.COError(mo, Sub() mo.SetProp("fraction", "Overall", Nothing, "", "mole", New Double() {1, 0}))
         Assert.Equal(6, CType(mo, ECapeBadArgument).position)
         Assert.Equal("ICapeThermoMaterialObject", e.interfaceName)

@@ -64,10 +64,12 @@ Public Class RulesTests
     End Sub
 
     <Fact>
-    Public Sub ALiquidPhaseFractionIsSetAsTheVapourComplement()
+    Public Sub ASecondLiquidPhaseFractionIsSetAsTheVapourComplement()
         Dim hy As New hyUtils.HYcallbacks
-        Dim q = Qualif("phaseFraction", "Liquid", "mole", True)
+        Dim q = Qualif("phaseFraction", "Liquid2", "mole", True)
         Assert.Equal(0.7, q.COproperty_Renamed.CO2HY(0.3, q, hy), 12)
+        q = Qualif("phaseFraction", "Liquid", "mole", True)
+        Assert.Equal(0.3, q.COproperty_Renamed.CO2HY(0.3, q, hy), 12)
         q = Qualif("phaseFraction", "Overall", "mole", True)
         Assert.Equal(0, q.COproperty_Renamed.CO2HY(0.3, q, hy), 12)
     End Sub
@@ -86,6 +88,39 @@ Public Class RulesTests
         Assert.ThrowsAny(Of Exception)(Sub() store.SetProp("octane", "Vapor", Nothing, "Pure", "", 1.0))
         Assert.Equal(101, Err.Number)
         Assert.Equal(New String() {"octaneCOMPBASED"}, store.Duplicate().propIDs)
+        store.numPhases = 2
+        store.phaseIDs = New String() {"Vapor", "Liquid"}
+        Assert.Equal(92.0, store.Duplicate().GetProp("octaneCOMPBASED", "Vapor", Nothing, "", ""))
+        store.propIDs = Array.CreateInstance(GetType(String), {2}, {1})
+        Assert.Equal(2, store.numProps)
+    End Sub
+
+    <Fact>
+    Public Sub TheExtendedStoreGivesEachConstantItsOwnRowAndRefusesUnknownNames()
+        Dim store As New ExtnMaterialClass
+        store.pureCompConstantNames = New String() {"id", "mw", "tc"}
+        store.pureCompConstants = New Object(,) {{"A", "B"}, {2.0, 3.0}, {100.0, 200.0}}
+        Dim r As Object(,) = store.GetComponentConstant(New String() {"mw", "tc"}, New String() {"A", "B"})
+        Assert.Equal(New Object(,) {{2.0, 3.0}, {100.0, 200.0}}, r)
+        Assert.ThrowsAny(Of Exception)(Sub() store.GetComponentConstant(New String() {"mw"}, New String() {"A", "C"}))
+        Assert.Equal(101, Err.Number)
+        Assert.ThrowsAny(Of Exception)(Sub() store.GetComponentConstant(New String() {"mw", "pc"}, New String() {"A"}))
+        Assert.Equal(101, Err.Number)
+    End Sub
+
+    <Fact>
+    Public Sub EnergiesComeFromEnthalpyEntropyAndCompressibility()
+        Dim f = New Host(connect:=False).Case_.Flowsheet.Streams.Item("Gas").Fluid
+        Dim hy As New hyUtils.HYcallbacks With {.fluidPhase = f, .fluid = f}
+        Dim t = f.Temperature.GetValue("K"), h = f.MolarEnthalpy.GetValue("J/gmole"), s = f.MolarEntropy.GetValue("J/gmole-K"), zRT = f.Compressibility.Value * 8.314472 * t
+        Dim special = Function(name As String, basis As String)
+                          Dim p As New COProperty
+                          p.init(name, 1)
+                          Return p.getValueSpecialProps(hy, Qualif(name, "Overall", basis))
+                      End Function
+        Assert.Equal(h - zRT, special("energy", "mole"), 6)
+        Assert.Equal(h - zRT - t * s, special("HelmholtzfreeEnergy", "mole"), 6)
+        Assert.Equal((h - t * s) / f.MolecularWeightValue * 1000, special("GibbsFreeEnergy", "mass"), 4)
     End Sub
 
     <Fact>

@@ -31,5 +31,8 @@ Public Class SelfTest
         Assert.DoesNotContain(texts, Function(t) t.StartsWith("Error while testing the unit."))
         Assert.DoesNotContain(texts, Function(t) t.Contains("Component Constants Test is not located"))
         Assert.DoesNotContain(texts, Function(t) t.StartsWith("calcprop"))
+        ' A constant that comes back when a failure was expected is reported.
+        texts = CloseBoxes(Sub() failedGetComponentConstant(h.Material("Feed1"), New String() {"molecularWeight"}, New String() {"Methane"}))
+        Assert.Contains(texts, Function(t) t.Contains("should have failed"))
     End Sub
 End Class
