@@ -17,11 +17,9 @@ Imports HYSYS
     Private Sub Class_Initialize_Renamed()
 
         ' PME.Agent ProgID changed into "PMEAgent.Agent". July 2003.
-        Dim ob
         ' With an empty first argument, GetObject attaches to an already running "PMEAgent.Agent"
         ' instance and does not start one, so construction raises an error if no agent is running.
-        ob = GetObject(, "PMEAgent.Agent")
-        m_PMEListener = ob
+        m_PMEListener = GetObject(, "PMEAgent.Agent")
     End Sub
 
     Public Sub New()
@@ -35,9 +33,7 @@ Imports HYSYS
     ''' </summary>
     Friend Sub InitPMEListener()
         ' PME.Agent ProgID changed into "PMEAgent.Agent". July 2003.
-        Dim ob
-        ob = GetObject(, "PMEAgent.Agent")
-        m_PMEListener = ob
+        m_PMEListener = GetObject(, "PMEAgent.Agent")
     End Sub
 
     Private Sub Class_Terminate_Renamed()

@@ -458,8 +458,7 @@ Friend Class COProperty
 crash:
         'errors are warnings to be forwarded only if it is not a simple setting problem
         If Me.worksWithoutPhase() Then Return 0
-        Dim msg As String = ""
-        Utils.forwardError(msg)
+        Utils.forwardError("")
 
     End Function
 

@@ -349,9 +349,7 @@ ErrorHandlePropertyNotSupportWantedQualifier:
             ' "COMPBASED" added. This keeps composition values apart from plain values with the
             ' same name.
             If VarType(compIds) <> vbNull Then 'can happen if there is only one component in overall composition
-                If VarType(compIds) <> vbNull Then
-                    property_Renamed = property_Renamed & "COMPBASED"
-                End If
+                property_Renamed = property_Renamed & "COMPBASED"
                 ' The IDs must match the stored component IDs in the same order for the first
                 ' numComponents entries. Otherwise error 102 is raised.
                 For i = 0 To m_numComponents - 1

@@ -2191,30 +2191,29 @@ error_hysys:
         m_COTHclient = Nothing
     End Sub
     Public Function getCompConstFromHy(ByRef coprop As String, ByRef comp As HYSYS.Component) As Object
-        Dim myComp As HYSYS.Component = comp
         Dim nameConst As String = CapeId(coprop)
 
         ' A constant name that is not listed here leaves the result as Nothing.
         Select Case nameConst
 
             Case CapeId("iupacName")
-                getCompConstFromHy = myComp.name
+                getCompConstFromHy = comp.name
 
             Case CapeId("molecularWeight")
-                getCompConstFromHy = myComp.MolecularWeightValue
+                getCompConstFromHy = comp.MolecularWeightValue
 
             Case CapeId("structureFormula")
-                getCompConstFromHy = Trim(myComp.Formula)
+                getCompConstFromHy = Trim(comp.Formula)
 
             Case CapeId("chemicalFormula")
-                getCompConstFromHy = Trim(myComp.Formula)
+                getCompConstFromHy = Trim(comp.Formula)
 
             Case CapeId("normalBoilingPoint")
                 ' Adding 273.15 reports the Celsius value in kelvin, so 100 becomes 373.15.
-                getCompConstFromHy = myComp.NormalBoilingPointValue + 273.15
+                getCompConstFromHy = comp.NormalBoilingPointValue + 273.15
 
             Case CapeId("liquidDensityAt25C")
-                getCompConstFromHy = myComp.StdLiquidDensity.GetValue("kg/m3")
+                getCompConstFromHy = comp.StdLiquidDensity.GetValue("kg/m3")
 
                 ' Converts kg/m3 to mol/m3. Multiplying by 1000 gives g/m3, and dividing by the
                 ' molecular weight in g/mol gives moles. For 997 kg/m3 and 18.015 the result is
@@ -2223,31 +2222,31 @@ error_hysys:
 
 
             Case CapeId("standardFormationEnthalpyGas")
-                getCompConstFromHy = myComp.HeatOfFormation.Value
+                getCompConstFromHy = comp.HeatOfFormation.Value
 
             Case CapeId("criticalTemperature")
 
-                getCompConstFromHy = myComp.CriticalTemperature.Value + 273.15
+                getCompConstFromHy = comp.CriticalTemperature.Value + 273.15
 
             Case CapeId("criticalPressure")
                 ' Multiplying by 1000 turns kPa into Pa, so 4,599 becomes 4,599,000.
-                getCompConstFromHy = myComp.CriticalPressure.Value * 1000.0
+                getCompConstFromHy = comp.CriticalPressure.Value * 1000.0
 
             Case CapeId("criticalVolume")
-                getCompConstFromHy = myComp.CriticalVolume.Value / 1000.0
+                getCompConstFromHy = comp.CriticalVolume.Value / 1000.0
 
             Case CapeId("acentricFactor")
-                getCompConstFromHy = myComp.Acentricity.Value
+                getCompConstFromHy = comp.Acentricity.Value
 
             Case CapeId("criticalDensity")
                 ' This is the inverse of the molar volume read in m3/gmole, which gives mol/m3.
-                getCompConstFromHy = 1.0 / myComp.CriticalVolume.GetValue("m3/gmole")
+                getCompConstFromHy = 1.0 / comp.CriticalVolume.GetValue("m3/gmole")
 
             Case CapeId("CriticalCompressibilityFactor")
                 ' Zc = Pc·Vc/(R·Tc), with Pc in Pa, Vc in m3/mol, R = 8.314472 J/(mol K) and Tc in
                 ' K. For Pc 4,599 kPa, Vc 9.86e-5 m3/mol and Tc 190.56 K the result is about
                 ' 0.286.
-                getCompConstFromHy = myComp.CriticalPressure.Value * 1000.0 * myComp.CriticalVolume.GetValue("m3/gmole") / (8.314472 * myComp.CriticalTemperature.GetValue("K"))
+                getCompConstFromHy = comp.CriticalPressure.Value * 1000.0 * comp.CriticalVolume.GetValue("m3/gmole") / (8.314472 * comp.CriticalTemperature.GetValue("K"))
 
 
             Case CapeId("liquidVolumeAt25C")
@@ -2258,13 +2257,12 @@ error_hysys:
             Case CapeId("DipoleMoment")
                 ' 3.335641E-30 is one debye in coulomb-metres, so 1.85 debye becomes about
                 ' 6.17e-30 C·m.
-                getCompConstFromHy = myComp.DipoleMomentValue * 3.335641E-30
+                getCompConstFromHy = comp.DipoleMomentValue * 3.335641E-30
 
 
             Case CapeId("GyrationRadius")
                 ' The stored value is scaled by 1e-10, so 3 becomes 3e-10.
-                getCompConstFromHy = myComp.RadiusOfGyrationValue * 10 ^ -10
+                getCompConstFromHy = comp.RadiusOfGyrationValue * 10 ^ -10
         End Select
-        myComp = Nothing
     End Function
 End Class

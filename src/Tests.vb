@@ -1936,9 +1936,7 @@ lbl_error:
 lbl_error2:
         ' A missing Pure result for a single phase is tolerated. Every other failed read is
         ' reported as not found.
-        If sameId(CalcType, "Pure") And Not sameId(phase, "Overall") Then
-            CalcType = CalcType
-        Else
+        If Not sameId(CalcType, "Pure") Or sameId(phase, "Overall") Then
             popUpError(100, "Get and check failed" & _
                 propQualifToStrAlways(pq) & " not found")
         End If

@@ -151,8 +151,7 @@ Friend Class Unit93Wrapper
         Exit Sub
 eh:
         If Not m_Listener Is Nothing Then m_Listener.MethodExecuted(m_unitId.ComponentName, "calculate", False)
-        Dim s As String = ""
-        forwardError(s)
+        forwardError("")
     End Sub
 
     Public Sub Initialize() Implements CAPEOPEN.ICapeUtilities.initialize, CAPEOPEN.ICapeUnit.initialize
@@ -164,8 +163,7 @@ eh:
         Exit Sub
 eh:
         If Not m_Listener Is Nothing Then m_Listener.MethodExecuted(m_unitId.ComponentName, "initialize", False)
-        Dim s As String = ""
-        forwardError(s)
+        forwardError("")
     End Sub
 
     ''' <summary>
@@ -184,14 +182,12 @@ eh:
             b = m_unit100.validate(message)
         End If
         ' b stays False unless the COV100 unit ran validate, so the listener sees False too.
-        b = b
         If Not m_Listener Is Nothing Then m_Listener.MethodExecuted(m_unitId.ComponentName, "validate", b)
         Validate = b
         Exit Function
 eh:
         If Not m_Listener Is Nothing Then m_Listener.MethodExecuted(m_unitId.ComponentName, "validate", False)
-        Dim s As String = ""
-        forwardError(s)
+        forwardError("")
     End Function
 
     Public Function Edit() As Integer Implements CAPEOPEN.ICapeUtilities.edit
@@ -200,15 +196,14 @@ eh:
 
         On Error GoTo eh
         If m_unitVersion = COIdentifiers.COVersions.COV100 Then
-            Edit = CType(m_unit100, CAPEOPEN.ICapeUtilities).edit
+            Edit = m_unitUt100.edit
         End If
 
         If Not m_Listener Is Nothing Then m_Listener.MethodExecuted(m_unitId.ComponentName, "edit", True)
         Exit Function
 eh:
         If Not m_Listener Is Nothing Then m_Listener.MethodExecuted(m_unitId.ComponentName, "edit", False)
-        Dim s As String = ""
-        forwardError(s)
+        forwardError("")
     End Function
 
     Public Sub ProduceReport(ByRef message As String) Implements CAPEOPEN.ICapeUnitReport.ProduceReport

@@ -282,7 +282,7 @@ exitSub:
         If ((eventArgs.CloseReason = CloseReason.UserClosing) And (Not zombie)) Then
             '  Do not unload, just hide
             Cancel = True
-            Dim hidesucceeded As Boolean = exitForm()
+            exitForm()
         End If
         eventArgs.Cancel = Cancel
     End Sub
@@ -300,7 +300,6 @@ exitSub:
 
     Private Sub SSTab1_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SSTab1.SelectedIndexChanged
         Static lastIndex As Short = SSTab1.SelectedIndex
-		Dim ghostTabNumber As Integer
         Dim VP_roots() As String
         Dim LP_roots() As String
         Dim PP_roots() As String
@@ -345,8 +344,7 @@ exitSub:
         End If
         Exit Sub
 initError:
-        ghostTabNumber = 100
-        Utils.popUpError(ghostTabNumber, "changing dialog tab " & step_, Nothing)
+        Utils.popUpError(100, "changing dialog tab " & step_, Nothing)
         lastIndex = SSTab1.SelectedIndex
     End Sub
 
