@@ -23,15 +23,15 @@ Friend Module COProperties
         m_propertiesList = New Collection
 
         'COThermo          name, COgroup,  COmoleunit,   CoMassUnit, HyCOfactor, hyCOoffset
-        prop = CreateCOProperty("enthalpy", 1, "J/gmole", "J/kg")
+        prop = CreateCOProperty("enthalpy", COProperty.COargGroup.coag_scalarvector, "J/gmole", "J/kg")
         prop.initPermissions(True, False)
 
-        prop = CreateCOProperty("entropy", 1, "J/gmole-K", "J/kg-K")
+        prop = CreateCOProperty("entropy", COProperty.COargGroup.coag_scalarvector, "J/gmole-K", "J/kg-K")
         prop.initPermissions(True, False)
 
-        prop = CreateCOProperty("fraction", 2)
+        prop = CreateCOProperty("fraction", COProperty.COargGroup.coag_Vector)
         prop.initPermissions(True, False)
-        prop = CreateCOProperty("flow", 2, "gmole/s", "kg/s")
+        prop = CreateCOProperty("flow", COProperty.COargGroup.coag_Vector, "gmole/s", "kg/s")
         If GetHyVersion() >= 3870 Then '3.8 has permissions
             prop.initPermissions(True, False) 'set permissions
         Else
@@ -43,35 +43,35 @@ Friend Module COProperties
 
         'phase wise properties (sometimes mixture properties)
 
-        prop = CreateCOProperty("phaseFraction", 4)
+        prop = CreateCOProperty("phaseFraction", COProperty.COargGroup.coag_scalar)
         prop.initPermissions(True, True)
 
         'once the phase fraction known, one can ask for the package to compute the total mixture flow (now permissible)
-        prop = CreateCOProperty("totalFlow", 4, "gmole/s", "kg/s")
+        prop = CreateCOProperty("totalFlow", COProperty.COargGroup.coag_scalar, "gmole/s", "kg/s")
         prop.initPermissions(True, False) 'set permissions
         prop.initHYCO("kgmole/s", 1000.0#, 0) 'total flow
 
-        prop = CreateCOProperty("temperature", 4, "K")
+        prop = CreateCOProperty("temperature", COProperty.COargGroup.coag_scalar, "K")
         prop.initPermissions(True, False)
-        prop = CreateCOProperty("pressure", 4, "Pa") 'CAPE-OPEN is always in Pascals
+        prop = CreateCOProperty("pressure", COProperty.COargGroup.coag_scalar, "Pa") 'CAPE-OPEN is always in Pascals
         prop.initPermissions(True, False)
         ' 101.325 kPa is 101325 Pa.
         prop.initHYCO("kPa", 1000.0#)
-        prop = CreateCOProperty("surfaceTension", 4, "N/m")
+        prop = CreateCOProperty("surfaceTension", COProperty.COargGroup.coag_scalar, "N/m")
         ' One dyne/cm is 0.001 N/m, so 72 dyne/cm is 0.072 N/m.
         prop.initHYCO("dyne/cm", 0.001)
 
         'Note: compressibilityFactor is no longer an allowed property
-        prop = CreateCOProperty("compressibility", 4)
-        prop = CreateCOProperty("compressibilityFactor", 4)
+        prop = CreateCOProperty("compressibility", COProperty.COargGroup.coag_scalar)
+        prop = CreateCOProperty("compressibilityFactor", COProperty.COargGroup.coag_scalar)
         'Note: viscosity and thermal conductivity "Molar" basis is not allowed
         '                "             " and the fluid phase is not a mixture
-        prop = CreateCOProperty("heatCapacity", 1, "J/gmole-K", "J/kg-K")
-        prop = CreateCOProperty("viscosity", 1, "Pa-s")
-        prop = CreateCOProperty("thermalConductivity", 1, "W/m-K")
-        prop = CreateCOProperty("volume", 1, "m3/gmole", "kg/m3")
+        prop = CreateCOProperty("heatCapacity", COProperty.COargGroup.coag_scalarvector, "J/gmole-K", "J/kg-K")
+        prop = CreateCOProperty("viscosity", COProperty.COargGroup.coag_scalarvector, "Pa-s")
+        prop = CreateCOProperty("thermalConductivity", COProperty.COargGroup.coag_scalarvector, "W/m-K")
+        prop = CreateCOProperty("volume", COProperty.COargGroup.coag_scalarvector, "m3/gmole", "kg/m3")
         prop.initHYCOPow(1.0#, -1.0#)
-        prop = CreateCOProperty("density", 1, "gmole/m3", "kg/m3")
+        prop = CreateCOProperty("density", COProperty.COargGroup.coag_scalarvector, "gmole/m3", "kg/m3")
         prop.initHYCO("kgmole/m3", 1000.0#)
 
         'stability test properties
@@ -98,7 +98,7 @@ Friend Module COProperties
         prop.initHYCO("m3/kgmole", 0.001)
         prop = CreateCOProperty("Acentricity", groupIndex)
         prop.SetPetroProp("Acentricity")
-        prop = CreateCOProperty("MolecularWeight", 1) 'was 4 can't see why
+        prop = CreateCOProperty("MolecularWeight", COProperty.COargGroup.coag_scalarvector) 'was 4 can't see why
         prop.SetPetroProp("Molecular Weight")
         prop = CreateCOProperty("LiquidDensity", groupIndex, "gmole/m3", "kg/m3")
         prop.SetPetroProp("Standard Liquid Density")

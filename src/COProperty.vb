@@ -730,13 +730,13 @@ unexpected:
                 ' Internal energy is taken as H - P V = H - Z R T. For mass basis, J/gmole divided
                 ' by molecular weight and times 1000 gives J/kg: 1000 J/gmole at MW 18 gives
                 ' about 55556.
-                result = fluidPhase.MolarEnthalpy.getValue("J/gmole") - 8.314472 * fluidPhase.Temperature.getValue("K") * fluidPhase.Compressibility
+                result = fluidPhase.MolarEnthalpy.getValue("J/gmole") - COIdentifiers.UcMOLARGASCONSTANT * fluidPhase.Temperature.getValue("K") * fluidPhase.Compressibility
                 If (Not isMole) Then result = (result / fluidPhase.MolecularWeightValue) * 1000
             Case COIdentifiers.CapeId("HelmholtzfreeEnergy")
                 ' Helmholtz energy is taken as U - T S = H - T (S + R Z), with the same mass
                 ' conversion as internal energy.
                 result = fluidPhase.MolarEnthalpy.getValue("J/gmole") - fluidPhase.Temperature.getValue("K") * (fluidPhase.MolarEntropy.getValue("J/gmole-K") + _
-                                         8.314472 * fluidPhase.Compressibility)
+                                         COIdentifiers.UcMOLARGASCONSTANT * fluidPhase.Compressibility)
                 If (Not isMole) Then result = (result / fluidPhase.MolecularWeightValue) * 1000
         End Select
         getValueSpecialProps = result

@@ -269,7 +269,7 @@ EH00:
         CType(p1, ThContainersLib.IRegisterableObject).RegisterProperties(Me.m_COTHenuReg)
         ' Properties are cleared before T, P and composition are set, so no value from an
         ' earlier call survives.
-        p1.ResetProperties(0)
+        p1.ResetProperties(ResetPropertiesSettings.eKeepNothing)
         p1.PhaseType = phaseType
         p1.Temperature = TdegK
         p1.Pressure = PkPa
@@ -331,7 +331,7 @@ EH01:
                 If moleFraction(vn) < 1.0E-30 Then
                     ' Vanishing fractions get exp(-70) instead of dividing by zero, so the log
                     ' variant yields -70.
-                    vfug(vn) = Math.Exp(-70)
+                    vfug(vn) = Math.Exp(COMTh2Hy.MIN_FUG)
                 Else
                     ' phi = f / (P * x), with P turned from kPa to Pa. Example: f = 50000, P =
                     ' 100 kPa, x = 0.5 gives 50000 / (100000 * 0.5) = 1.0.

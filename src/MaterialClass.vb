@@ -2246,7 +2246,7 @@ error_hysys:
                 ' Zc = Pc·Vc/(R·Tc), with Pc in Pa, Vc in m3/mol, R = 8.314472 J/(mol K) and Tc in
                 ' K. For Pc 4,599 kPa, Vc 9.86e-5 m3/mol and Tc 190.56 K the result is about
                 ' 0.286.
-                getCompConstFromHy = comp.CriticalPressure.Value * 1000.0 * comp.CriticalVolume.GetValue("m3/gmole") / (8.314472 * comp.CriticalTemperature.GetValue("K"))
+                getCompConstFromHy = comp.CriticalPressure.Value * 1000.0 * comp.CriticalVolume.GetValue("m3/gmole") / (UcMOLARGASCONSTANT * comp.CriticalTemperature.GetValue("K"))
 
 
             Case CapeId("liquidVolumeAt25C")

@@ -663,21 +663,21 @@ lbl_exit:
         Dim vvv(4) As Double, F(4) As Double
 
         F(2) = 1.0035 : F(3) = 0.99707
-        F(0) = Math.Exp(-70)
+        F(0) = Math.Exp(MIN_FUG)
         F(4) = 0.97324 : F(1) = 0.9552
 
         vvv(2) = 2379.4 : vvv(3) = 186.08
         ' Entry 0 belongs to m_allcomps(0), which setMatObj gives zero mole fraction, so
         ' GetAndCheck zeroes that entry anyway. Exp(-70) is used instead of 0 so that Math.Log
         ' below gives -70 rather than -Infinity.
-        vvv(0) = Math.Exp(-70)
+        vvv(0) = Math.Exp(MIN_FUG)
         vvv(4) = 0.0209 : vvv(1) = 0.0000239
 
         testFugCoef = testCOMThermoProp(matobj, "fugacityCoefficient", T, p, F, vvv)
 
         Dim actCoef(4) As Double
         actCoef(2) = 2376.1 : actCoef(3) = 186.72
-        actCoef(0) = Math.Exp(-70)
+        actCoef(0) = Math.Exp(MIN_FUG)
         actCoef(4) = 1.0032 : actCoef(1) = 1.0331
 
         testCOMThermoProp(matobj, "activityCoefficient", T, p, Nothing, actCoef)

@@ -115,7 +115,7 @@ Friend Class frmConfigureUnit
         cboEntriesKeyPressed = KeyAscii
         ' True only for Enter (13) or char 0. Every other key skips straight to exitSub and passes
         ' through unchanged.
-        If Not ((cboEntriesKeyPressed <> 13) And (cboEntriesKeyPressed <> 0)) Then
+        If Not ((cboEntriesKeyPressed <> Keys.Enter) And (cboEntriesKeyPressed <> 0)) Then
             ' Errors from the parameter calls below land in the trace box rather than propagating
             ' out of the key handler.
             On Error GoTo changeValueError
