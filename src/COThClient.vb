@@ -296,18 +296,16 @@ EH01:
     Friend Function getFugFromHY31(ByRef pq As PropQualif, ByRef TdegK As Double, ByRef PkPa As Double, ByRef moleFraction As Object, ByRef hyphase As HYcallbacks) As Object
         Dim l_prop As COProperty
         Dim vfug As Object
-        Dim i As Boolean
-        Dim coacros As Boolean
+        Dim isLog As Boolean
         Dim flagfug As Boolean
         Dim vn As Integer
 
         '
         ' resolve the conditions which are not to be changed by default
         '
-        coacros = Not isHYSYS31
         ' containsString matches fugacity, fugacityCoefficient and logFugacityCoefficient
         ' alike.
-        If coacros Or Not containsString(pq.PropNames, "fugacity") Or fluidPackUsesCOMThermo(hyphase.fluidPhase.FluidPackage) Then
+        If Not isHYSYS31 Or Not containsString(pq.PropNames, "fugacity") Or fluidPackUsesCOMThermo(hyphase.fluidPhase.FluidPackage) Then
             getFugFromHY31 = vbNullString
             Exit Function
         End If
@@ -326,7 +324,7 @@ EH01:
         Call l_prop.HY2COarray(vfug, pq, hyphase)
         If flagfug Then
             ' True only for the log variant, which gets a logarithm after the division.
-            i = sameId(pq.PropNames, "logFugacityCoefficient")
+            isLog = sameId(pq.PropNames, "logFugacityCoefficient")
             For vn = LBound(vfug) To UBound(vfug)
                 If moleFraction(vn) < 1.0E-30 Then
                     ' Vanishing fractions get exp(-70) instead of dividing by zero, so the log
@@ -337,7 +335,7 @@ EH01:
                     ' 100 kPa, x = 0.5 gives 50000 / (100000 * 0.5) = 1.0.
                     vfug(vn) = vfug(vn) / (PkPa * 1000! * moleFraction(vn))
                 End If
-                If i Then
+                If isLog Then
                     vfug(vn) = Math.Log(vfug(vn))
                 End If
             Next

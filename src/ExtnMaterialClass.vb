@@ -215,23 +215,23 @@ Friend Class ExtnMaterialClass
         Dim compUB As Integer
         Dim propsLB As Integer
         Dim propsUB As Integer
-        Dim sts1 As Boolean
-        Dim sts2 As Boolean
+        Dim compIdsOK As Boolean
+        Dim propsOK As Boolean
         Dim i As Integer
         Dim j As Integer
         Dim m As Integer
         Dim n As Integer
         Dim FoundProp As Boolean
         Dim FoundComp As Boolean
-        Dim aPhasePosition As Integer
+        Dim aConstPosition As Integer
         Dim aCompPosition As Integer
         Dim returnArray(,) As Object
 
         ' Both arguments must be string arrays. Otherwise error 100 is raised.
-        sts1 = CheckSAFEARRAY(compIds, 8200, compLB, compUB)
-        sts2 = CheckSAFEARRAY(props, 8200, propsLB, propsUB)
+        compIdsOK = CheckSAFEARRAY(compIds, 8200, compLB, compUB)
+        propsOK = CheckSAFEARRAY(props, 8200, propsLB, propsUB)
 
-        If Not (sts1 = False Or sts2 = False) Then
+        If Not (compIdsOK = False Or propsOK = False) Then
             ' The result has one row per requested property and one column per requested
             ' component. For example, props 0..1 and compIds 0..2 give a 2 x 3 array.
             ReDim returnArray(propsUB, compUB)
@@ -242,8 +242,8 @@ Friend Class ExtnMaterialClass
                 FoundProp = False
                 ' A constant name's position in pureCompConstantNames is also the row of
                 ' pureCompConstants that holds its values. The two must stay aligned.
-                For aPhasePosition = LBound(pureCompConstantNames) To UBound(pureCompConstantNames)
-                    If props(i) = pureCompConstantNames(aPhasePosition) Then
+                For aConstPosition = LBound(pureCompConstantNames) To UBound(pureCompConstantNames)
+                    If props(i) = pureCompConstantNames(aConstPosition) Then
                         FoundProp = True
                         For aCompPosition = compLB To compUB
                             FoundComp = False
@@ -252,7 +252,7 @@ Friend Class ExtnMaterialClass
                                 ' column is one component.
                                 If pureCompConstants(0, j) = compIds(aCompPosition) Then
                                     FoundComp = True
-                                    returnArray(m, n) = pureCompConstants(aPhasePosition, j)
+                                    returnArray(m, n) = pureCompConstants(aConstPosition, j)
                                     n = n + 1
                                     Exit For
                                 End If

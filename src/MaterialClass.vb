@@ -733,13 +733,13 @@ errHandler:
     ' Devuelve los nombres CAPE-OPEN de las fases presentes en HYSYS, junto con las referencias a esas fases
     Private Function getCOPhaseNames(ByRef phaseRefs() As Object) As Object
         Dim i As Integer
-        Dim obtledPh As HYSYS.FluidPhase
+        Dim phase As HYSYS.FluidPhase
         Dim phases As HYSYS.FluidPhases = m_fluid.FluidPhases
         Dim phaseNames() As String
         Dim liquid1, liquid2 As Boolean
 
         'Get phases present in hysys
-        For Each obtledPh In phases
+        For Each phase In phases
 
             ' tentative number of phases
             ReDim Preserve phaseNames(i)
@@ -747,10 +747,10 @@ errHandler:
 
             ' Vapour maps to Vapor and solid to Solid. The first liquid becomes Liquid and a
             ' second one Liquid2. phaseRefs holds the phase object at the same index as its name.
-            Select Case obtledPh.PhaseType
+            Select Case phase.PhaseType
                 Case PhaseType_enum.ptVapourPhase
                     phaseNames(i) = "Vapor"
-                    phaseRefs(i) = obtledPh
+                    phaseRefs(i) = phase
                     i = i + 1
                 Case PhaseType_enum.ptLiquidPhase
                     If liquid1 Then
@@ -765,7 +765,7 @@ errHandler:
                         phaseNames(i) = "Liquid"
 
                     End If
-                    phaseRefs(i) = obtledPh
+                    phaseRefs(i) = phase
                     i = i + 1
                 ' A ptLiquid2Phase always becomes Liquid2, even when no Liquid came before it.
                 Case PhaseType_enum.ptLiquid2Phase
@@ -777,11 +777,11 @@ errHandler:
                     ' I set here liquid2 because we wont know this phase being unstable 
                     ' when we fill this CO phase array
                     liquid2 = True
-                    phaseRefs(i) = obtledPh
+                    phaseRefs(i) = phase
                     i = i + 1
                 Case PhaseType_enum.ptSolidPhase
                     phaseNames(i) = "Solid"
-                    phaseRefs(i) = obtledPh
+                    phaseRefs(i) = phase
                     i = i + 1
 
 

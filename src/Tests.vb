@@ -284,17 +284,17 @@ err_exit:
         Dim comps As Object
 
         comps = mo.ComponentIds
-        Dim AvImplemetediHYcomponents As Object
-        ReDim AvImplemetediHYcomponents(4)
-        AvImplemetediHYcomponents(0) = HyHYDROGEN
-        AvImplemetediHYcomponents(1) = HyMETHANE
-        AvImplemetediHYcomponents(2) = HyBENZENE
-        AvImplemetediHYcomponents(3) = HyTOLUENE
-        AvImplemetediHYcomponents(4) = HyBIPHENYL
+        Dim implementedHYcomponents As Object
+        ReDim implementedHYcomponents(4)
+        implementedHYcomponents(0) = HyHYDROGEN
+        implementedHYcomponents(1) = HyMETHANE
+        implementedHYcomponents(2) = HyBENZENE
+        implementedHYcomponents(3) = HyTOLUENE
+        implementedHYcomponents(4) = HyBIPHENYL
 
         ' The position in the Hy list selects the id at the same position in ComponentIds, so this
         ' relies on the order that testTMObjects expects.
-        i = findPosition(AvImplemetediHYcomponents, HYcompName)
+        i = findPosition(implementedHYcomponents, HYcompName)
         HYcompNameToPPcompName = comps(i)
     End Function
 
@@ -377,8 +377,8 @@ err_exit:
         Dim iPhase As Integer
         Dim props() As String
         Dim N As Int32, propN As String, maxP As Object
-        Dim phaseForprops As Object, xcare As Boolean
-        Dim xCalcWith As Boolean
+        Dim phaseForprops As Object, twoPhasePass As Boolean
+        Dim withOverall As Boolean
 
         ' Each material object is set 0.1 K above the previous one: the feed at 300.0 K and the
         ' delta object at 300.1 K. This leaves mObjT at 300.2 after the loop.
@@ -469,8 +469,8 @@ err_exit:
             For iPhase = 1 To 2
                 ' The second outer pass handles two-phase properties, which are calculated only
                 ' under the single phase id "VaporLiquid".
-                xcare = iPhase = 2
-                If xcare Then
+                twoPhasePass = iPhase = 2
+                If twoPhasePass Then
                     ReDim phaseForprops(0)
                     phaseForprops(0) = "VaporLiquid"
                 Else
@@ -479,9 +479,9 @@ err_exit:
                     phaseForprops(1) = "Liquid"
                 End If
                 For i = 0 To presentPhases
-                    xCalcWith = i = 1
-                    If Not xcare Then
-                        If xCalcWith Then
+                    withOverall = i = 1
+                    If Not twoPhasePass Then
+                        If withOverall Then
                             ReDim Preserve phaseForprops(2)
                             phaseForprops(2) = "Overall"
                         Else
@@ -495,10 +495,10 @@ err_exit:
                         ' Each property lands in exactly one pass. Its two-phase flag must match
                         ' the outer pass and, with m_useOverall, its Overall acceptance must match
                         ' the inner pass.
-                        If mayBeCalculated(propN) AndAlso xcare = _
+                        If mayBeCalculated(propN) AndAlso twoPhasePass = _
                                 flexibleAcceptsTwoPhase(propN) _
                                 AndAlso (Not m_testOptions.m_useOverall Or _
-                                xCalcWith = acceptsOverall(propN)) Then
+                                withOverall = acceptsOverall(propN)) Then
                             addToVariant(props, propN)
                         End If
                     Next
@@ -570,7 +570,7 @@ lbl_error:
             ByVal props As Object, ByVal phases As Object)
         Dim i As Int16
         Dim phase(0) As String
-        Dim jjj() As String
+        Dim phaseProps() As String
         Dim nPhases As Object
         Dim calctpe As String
         Dim maxC As Int16
@@ -590,26 +590,26 @@ lbl_error:
         ' Each phase gets its own CalcProp call, so a failure names a single phase.
         For i = LBound(phases) To UBound(phases)
             phase(0) = phases(i)
-            jjj = props
+            phaseProps = props
             ' surfaceTension is never requested for Vapor, and for no phase at all when m_isMF is
             ' set.
             If sameId(phase(0), "Vapor") Or m_isMF Then
-                removeIfExisting(jjj, "surfaceTension")
+                removeIfExisting(phaseProps, "surfaceTension")
             End If
             calctpe = "Mixture"
-            nPhases = varLength(jjj)
+            nPhases = varLength(phaseProps)
 
-            ReDim Preserve jjj(nPhases - 1)
-            moCalcPropCore(mo, jjj, phase, calctpe)
+            ReDim Preserve phaseProps(nPhases - 1)
+            moCalcPropCore(mo, phaseProps, phase, calctpe)
 
             If m_pureFailed Then
                 calctpe = "Pure"
-                moCalcPropCore(mo, jjj, phase, calctpe)
+                moCalcPropCore(mo, phaseProps, phase, calctpe)
                 m_pureFailed = True
             End If
         Next
 
-        ReDim Preserve jjj(maxC)
+        ReDim Preserve phaseProps(maxC)
 
         props(0) = "viscosity"
         Exit Sub
@@ -660,20 +660,20 @@ lbl_exit:
     Public Function testFugCoef(ByRef matobj As ICapeThermoMaterialObject, _
             ByVal T As Double, ByVal p As Double) As Object
 
-        Dim vvv(4) As Double, F(4) As Double
+        Dim liqFugCoef(4) As Double, vapFugCoef(4) As Double
 
-        F(2) = 1.0035 : F(3) = 0.99707
-        F(0) = Math.Exp(MIN_FUG)
-        F(4) = 0.97324 : F(1) = 0.9552
+        vapFugCoef(2) = 1.0035 : vapFugCoef(3) = 0.99707
+        vapFugCoef(0) = Math.Exp(MIN_FUG)
+        vapFugCoef(4) = 0.97324 : vapFugCoef(1) = 0.9552
 
-        vvv(2) = 2379.4 : vvv(3) = 186.08
+        liqFugCoef(2) = 2379.4 : liqFugCoef(3) = 186.08
         ' Entry 0 belongs to m_allcomps(0), which setMatObj gives zero mole fraction, so
         ' GetAndCheck zeroes that entry anyway. Exp(-70) is used instead of 0 so that Math.Log
         ' below gives -70 rather than -Infinity.
-        vvv(0) = Math.Exp(MIN_FUG)
-        vvv(4) = 0.0209 : vvv(1) = 0.0000239
+        liqFugCoef(0) = Math.Exp(MIN_FUG)
+        liqFugCoef(4) = 0.0209 : liqFugCoef(1) = 0.0000239
 
-        testFugCoef = testCOMThermoProp(matobj, "fugacityCoefficient", T, p, F, vvv)
+        testFugCoef = testCOMThermoProp(matobj, "fugacityCoefficient", T, p, vapFugCoef, liqFugCoef)
 
         Dim actCoef(4) As Double
         actCoef(2) = 2376.1 : actCoef(3) = 186.72
@@ -688,12 +688,12 @@ lbl_exit:
         ' The log properties are checked against the natural logs of the same references.
         ' testCOMThermoProp doubles the tolerance for them.
         For i = 0 To 4
-            F(i) = Math.Log(F(i))
-            vvv(i) = Math.Log(vvv(i))
+            vapFugCoef(i) = Math.Log(vapFugCoef(i))
+            liqFugCoef(i) = Math.Log(liqFugCoef(i))
         Next
 
         testCOMThermoProp(matobj, "logFugacityCoefficient", _
-        T, p, F, vvv)
+        T, p, vapFugCoef, liqFugCoef)
 
         Dim dLnTfDT(4) As Double, dVmT(4) As Double
 
@@ -1257,51 +1257,51 @@ lbl_error:
         Dim x As Double
         Dim prop As String
         Dim op0 As Object, op1 As Object, difOp As Object
-        Dim presProps() As String, prozes() As String
-        Dim npro As String
+        Dim presProps() As String, presPhases() As String
+        Dim variedProp As String
 
-        ReDim presProps(0), prozes(0)
+        ReDim presProps(0), presPhases(0)
 
         For i = LBound(m_supportedProps) To UBound(m_supportedProps)
             propName = m_supportedProps(i)
             If isTderivative(propName) Or isPderivative(propName) Then
                 prop = getRootProperty(propName)
                 presProps(0) = prop
-                prozes(0) = PhaseForProp(prop)
+                presPhases(0) = PhaseForProp(prop)
 
-                npro = IIf(isTderivative(propName), "temperature", "pressure")
-                x = SAGetProp(GetPropAuto(matobj, npro, Nothing))
+                variedProp = IIf(isTderivative(propName), "temperature", "pressure")
+                x = SAGetProp(GetPropAuto(matobj, variedProp, Nothing))
 
                 ' This is a central difference. The base value is stepped to x * 0.9995 and x *
                 ' 1.0005, a span of x * 0.001. At 300 K that is 299.85 to 300.15 K; at 200000 Pa
                 ' it is 199900 to 200100 Pa.
-                SetPropAuto(matobj, npro, x * 0.9995, Nothing)
+                SetPropAuto(matobj, variedProp, x * 0.9995, Nothing)
 
-                matobj.CalcProp(presProps, prozes, getCalctype(prop))
+                matobj.CalcProp(presProps, presPhases, getCalctype(prop))
                 op0 = GetPropAuto(matobj, prop, Nothing)
                 ' If the root property cannot be read, its derivative is skipped rather than
                 ' reported as wrong, once the original value is restored.
                 If IsNothing(op0) Then
                     popUpError(100, "prop " & prop & " failed when trying to test " & propName)
-                    SetPropAuto(matobj, npro, x, Nothing)
+                    SetPropAuto(matobj, variedProp, x, Nothing)
                     GoTo nxtProp
                 End If
-                SetPropAuto(matobj, npro, x * 1.0005, Nothing)
+                SetPropAuto(matobj, variedProp, x * 1.0005, Nothing)
 
-                matobj.CalcProp(presProps, prozes, getCalctype(prop))
+                matobj.CalcProp(presProps, presPhases, getCalctype(prop))
                 op1 = GetPropAuto(matobj, prop, Nothing)
                 ReDim difOp(UBound(op1))
                 For j = LBound(op1) To UBound(op1)
                     difOp(j) = (op1(j) - op0(j)) / (x * 0.001) 'in SI units
                 Next
                 ' The reference is the finite difference, accepted within 3 %.
-                GetAndCheck(matobj, propName, prozes(0), Nothing, getCalctype(propName), _
+                GetAndCheck(matobj, propName, presPhases(0), Nothing, getCalctype(propName), _
                             getBasis(propName), difOp, 0.03)
                 ' The original value is restored and the root property recalculated, so later
                 ' tests see the unchanged state.
-                SetPropAuto(matobj, npro, x, Nothing)
+                SetPropAuto(matobj, variedProp, x, Nothing)
 
-                matobj.CalcProp(presProps, prozes, getCalctype(prop))
+                matobj.CalcProp(presProps, presPhases, getCalctype(prop))
             End If
 nxtProp:
         Next
@@ -1310,7 +1310,7 @@ lbl_error:
         popUpError(100, "Crash in testDeriv. Props:" & _
             variantToStrAlways(presProps) & _
             ", phases:" & _
-            variantToStrAlways(prozes))
+            variantToStrAlways(presPhases))
     End Sub
 
     Public Sub getTests(ByRef matobj As ICapeThermoMaterialObject, ByRef p As Double, ByRef T As Double, _

@@ -60,19 +60,19 @@ Friend Class frmConfigureUnit
 
     ' checks if "grid" has an entry at  "row" and "col". To be used when variables are changed in the code
     Private Sub updateMatrix(ByRef grid As DataGridView, ByRef row As Integer, ByRef col As Integer)
-        Dim var As String
-        Dim val As String
-        Dim unit As String
-        Dim valCombo As String
+        Dim portType As String
+        Dim direction As String
+        Dim portId As String
+        Dim materialName As String
         ' Reads Port ID (0), Port type (1) and Direction (2) of the row. They are passed to
         ' Connect as direction, type, ID, then the chosen material.
-        var = FormUtils.getTextFromGrid(grid, row, 1) : val = FormUtils.getTextFromGrid(grid, row, 2) : unit = FormUtils.getTextFromGrid(grid, row, 0)
+        portType = FormUtils.getTextFromGrid(grid, row, 1) : direction = FormUtils.getTextFromGrid(grid, row, 2) : portId = FormUtils.getTextFromGrid(grid, row, 0)
         ' Empty combo text leaves the connection untouched. Disconnecting goes through the Delete
         ' key in fgConnections_KeyDownEvent instead.
         If cboEntries.Text <> vbNullString Then
-            valCombo = cboEntries.Text
+            materialName = cboEntries.Text
             FormUtils.putTextToGrid(grid, row, col, cboEntries.Text)
-            parent_Renamed.Connect(val, var, unit, valCombo)
+            parent_Renamed.Connect(direction, portType, portId, materialName)
             ' The grid is refilled from the parent so the cell shows what Connect actually made,
             ' not just the typed text.
             parent_Renamed.FillConnectionsMatrix(grid)
@@ -80,7 +80,7 @@ Friend Class frmConfigureUnit
         End If
     End Sub
 
-    Private Sub cboEntries_SelectionChangeCommited(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboEntries.SelectionChangeCommitted
+    Private Sub cboEntries_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboEntries.SelectionChangeCommitted
         ' Text may not yet show the new item when this event fires, so it is copied first. A
         ' synthetic Enter then commits it exactly like a typed value.
         cboEntries.Text = CStr(cboEntries.SelectedItem)
@@ -550,8 +550,8 @@ displayError:
     End Sub
 
     Private Sub fgConnections_ClickEvent(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles fgConnections.Click
-        Dim var As String
-        Dim portname As String
+        Dim direction As String
+        Dim portType As String
         Dim celletta As DataGridViewCell
 
         ' makes sure we checked something
@@ -560,11 +560,11 @@ displayError:
             celletta = fgConnections.SelectedCells.Item(0)
             colfgConnections = celletta.ColumnIndex
             rowfgConnections = celletta.RowIndex
-            portname = FormUtils.getTextFromGrid(fgConnections, celletta.RowIndex, 1)
-            var = FormUtils.getTextFromGrid(fgConnections, celletta.RowIndex, 2)
+            portType = FormUtils.getTextFromGrid(fgConnections, celletta.RowIndex, 1)
+            direction = FormUtils.getTextFromGrid(fgConnections, celletta.RowIndex, 2)
             ' Fills the combo with candidates for this row's type (column 1) and direction (column
             ' 2).
-            parent_Renamed.GenerateAttachables(cboEntries, var, portname)
+            parent_Renamed.GenerateAttachables(cboEntries, direction, portType)
             If Not celletta.Value Is Nothing Then
                  cboEntries.Text = celletta.Value.ToString()
             Else
@@ -630,12 +630,12 @@ displayError:
                 ' Delete disconnects the selected row's material using columns 2, 1, 0 and 3, then
                 ' refills the grid.
                 If eventArgs.KeyCode = Keys.Delete Then
-                    Dim thisvar As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 2)
-                    Dim thisvarValue As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 1)
-                    Dim thisUnit As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 0)
-                    Dim thisvarAttachable As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 3)
+                    Dim direction As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 2)
+                    Dim portType As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 1)
+                    Dim portId As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 0)
+                    Dim materialName As String = FormUtils.getTextFromGrid(fgConnections, rowfgConnections, 3)
                     cboEntries.Text = vbNullString
-                    parent_Renamed.Disconnect(thisvar, thisvarValue, thisUnit, thisvarAttachable)
+                    parent_Renamed.Disconnect(direction, portType, portId, materialName)
                     parent_Renamed.FillConnectionsMatrix(fgConnections)
                     parent_Renamed.UpdateTraceWindow(txtTrace, True)
                 Else
