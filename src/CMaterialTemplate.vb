@@ -55,7 +55,7 @@ error_handler:
     ''' </summary>
     Public Function CreateMaterialObject() As Object Implements ICapeThermoMaterialTemplate.CreateMaterialObject
         Dim oFlws As Collection = New Collection
-        Dim m_hyCase As HYSYS.SimulationCase
+        Dim hyCase As HYSYS.SimulationCase
         Dim templateFlsw As Flowsheet
         Dim hyStr As ProcessStream
         Dim streamRemove As Boolean
@@ -64,8 +64,8 @@ error_handler:
 
         On Error GoTo error_handler
         oFp = m_fp.Parent
-        m_hyCase = m_parent.hContainer.SimulationCase
-        oFlws.Add(m_hyCase.Flowsheet)
+        hyCase = m_parent.hContainer.SimulationCase
+        oFlws.Add(hyCase.Flowsheet)
         Dim flsw As Flowsheet
 
         'Find a stream living in the same flsw for the current flowPackage
@@ -94,12 +94,12 @@ error_handler:
             ' This branch runs only when no flowsheet uses m_fp. The root flowsheet is then
             ' switched to m_fp, and oldFluidPackage records the package to restore.
             If templateFlsw Is Nothing Then
-                templateFlsw = m_hyCase.Flowsheet
+                templateFlsw = hyCase.Flowsheet
                 oldFluidPackage = templateFlsw.FluidPackage
-                m_hyCase.EnterPseudoBasisEnvironment()
+                hyCase.EnterPseudoBasisEnvironment()
                 templateFlsw.FluidPackage = m_fp
 
-                m_hyCase.ExitPseudoEnvironment()
+                hyCase.ExitPseudoEnvironment()
             End If
             hyStr = templateFlsw.Streams.Add("temporalProcStreamCAPEOPEN")
             streamRemove = True
@@ -111,15 +111,15 @@ error_handler:
         ' oldFluidPackage is set only in the switch branch, so the package is restored only when
         ' it was changed. The restore waits until the material has been created from the stream.
         If Not oldFluidPackage Is Nothing Then
-            m_hyCase.EnterPseudoBasisEnvironment()
+            hyCase.EnterPseudoBasisEnvironment()
             templateFlsw.FluidPackage = oldFluidPackage
-            m_hyCase.ExitPseudoEnvironment()
+            hyCase.ExitPseudoEnvironment()
         End If
-        Dim m_obj As MaterialClass = CType(CreateMaterialObject, MaterialClass)
+        Dim material As MaterialClass = CType(CreateMaterialObject, MaterialClass)
         ' When the fluid package does not use COM thermo, the material gets the parent's vapour
         ' and liquid models.
         If Not hyUtils.fluidPackUsesCOMThermo(m_fp) Then
-            m_obj.SetCOMThermoModel((m_parent.vaporModel), (m_parent.liquidModel))
+            material.SetCOMThermoModel((m_parent.vaporModel), (m_parent.liquidModel))
         End If
         If streamRemove Then
             templateFlsw.Streams.Remove("temporalProcStreamCAPEOPEN")
@@ -129,9 +129,9 @@ error_handler:
 ' changed them, then records an ECapeUnknownHR error and raises it.
 error_handler:
         If Not oldFluidPackage Is Nothing Then
-            m_hyCase.EnterPseudoBasisEnvironment()
+            hyCase.EnterPseudoBasisEnvironment()
             templateFlsw.FluidPackage = oldFluidPackage
-            m_hyCase.ExitPseudoEnvironment()
+            hyCase.ExitPseudoEnvironment()
         End If
         If streamRemove Then templateFlsw.Streams.Remove("temporalProcStreamCAPEOPEN")
         m_error.setCOError("CreateMaterialObject", "Unexpected error when ", eCapeErrorInterfaceHR_tag.ECapeUnknownHR, 0, "ICapeThermoMaterialTemplate")

@@ -185,11 +185,11 @@ Partial Friend Module COGents
 
     Public Sub COGents_ForwardMonitoring(ByRef myparam As CAPEOPEN.ICapeParameter, ByRef userVal As Object, _
     ByRef PMCName As String, ByRef varName As String, ByRef myListener As PMEinterfaces.ICapeListener)
-        Dim m_eMessage As String
+        Dim message As String
         ' Validate runs first so the message passed to the listener matches the parameter's
         ' current value.
-        myparam.Validate(m_eMessage)
-        myListener.SetVariableChanged(PMCName, varName, (myparam.value), m_eMessage)
+        myparam.Validate(message)
+        myListener.SetVariableChanged(PMCName, varName, (myparam.value), message)
 
     End Sub
 

@@ -11,12 +11,7 @@ Imports System.Runtime.InteropServices.Marshal
 Module COIdentifiers
     'Error codes"
     Public Const CAPE_BAD_INT As Short = -1
-#Disable Warning BC42102 ' XML Comment contains malformed XML: XML comment has too many elements at global scope
-    ''' <summary>
-    ''' 4 sentinel values for visualBasic enumerations which are not CO (which have lower values)
-    ''' </summary>
-    ''' <remarks></remarks>
-#Enable Warning BC42102 ' XML Comment contains malformed XML: XML comment has too many elements at global scope
+    ' 4 sentinel values for visualBasic enumerations which are not CO (which have lower values)
     ''' <summary>
     ''' These negative values share the eCapeParamType range with the CO members. paramCAPEType
     ''' returns them and paramTypeName names them, so they must stay distinct from every CO member
