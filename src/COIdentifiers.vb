@@ -434,7 +434,7 @@ Module COIdentifiers
         Dim prop As String = getRootProperty(nonConstProp)
         acceptsMoleBasis = True
         Select Case CapeId(prop)
-            Case CapeId(PpDENSITY), CapeId(PpENTHALPY), CapeId(PpENTROPY), CapeId(PpEXCESSENTHALPY), CapeId(PpEXCESSENTROPY), CapeId("excessEnergy"), CapeId(PpEXCESSHELMHOLTZFREEENERGY), CapeId("excessEnergy")
+            Case CapeId(PpDENSITY), CapeId(PpENTHALPY), CapeId(PpENTROPY), CapeId(PpEXCESSENTHALPY), CapeId(PpEXCESSENTROPY), CapeId(PpEXCESSGIBBSFREEENERGY), CapeId(PpEXCESSHELMHOLTZFREEENERGY), CapeId(PpEXCESSENERGY)
             Case CapeId(PpEXCESSVOLUME), CapeId(PpFLOW), CapeId(PpFRACTION), CapeId(PpGIBBSFREEENERGY), CapeId(PpHEATCAPACITY)
             Case CapeId(PpHEATCAPACITYCV), CapeId(PpHELMHOLTZFREEENERGY), CapeId(PpPHASEFRACTION), CapeId(PpTOTALFLOW), CapeId(PpVOLUME)
             Case Else : acceptsMoleBasis = False
@@ -541,8 +541,8 @@ Module COIdentifiers
         propQualifToStrAlways &= Utils.variantToStrAlways(pq.phases, Nothing, False) & ","
         propQualifToStrAlways &= Utils.variantToStrAlways(pq.compIds, Nothing, False) & ","
         Select Case CapeId(prStr)
-            Case CapeId(PpDENSITY), CapeId(PpENTHALPY), CapeId(PpENTROPY), CapeId(PpEXCESSENTHALPY), CapeId(PpEXCESSENTROPY), CapeId("excessEnergy"),
-            CapeId(PpEXCESSHELMHOLTZFREEENERGY), CapeId("excessEnergy"),
+            Case CapeId(PpDENSITY), CapeId(PpENTHALPY), CapeId(PpENTROPY), CapeId(PpEXCESSENTHALPY), CapeId(PpEXCESSENTROPY), CapeId(PpEXCESSGIBBSFREEENERGY),
+            CapeId(PpEXCESSHELMHOLTZFREEENERGY), CapeId(PpEXCESSENERGY),
             CapeId(PpEXCESSVOLUME), CapeId(PpFLOW), CapeId(PpFRACTION), CapeId(PpGIBBSFREEENERGY), CapeId(PpHEATCAPACITY), CapeId(PpHEATCAPACITYCV),
             CapeId(PpHELMHOLTZFREEENERGY), CapeId(PpPHASEFRACTION), CapeId(PpTOTALFLOW)
                 propQualifToStrAlways &= Utils.variantToStrAlways(pq.basis, Nothing, False) & ","

@@ -115,17 +115,17 @@ Friend Module COProperties
         'both temperatures and fractions
         groupIndex = 98
         prop = CreateCOProperty("CutPointCurve", groupIndex)
-        prop.SetPetroProp("bptableutility")
+        prop.SetPetroProp(HyTPButil)
         prop = CreateCOProperty("D86Curve", groupIndex, "K")
-        prop.SetPetroProp("bptableutility")
+        prop.SetPetroProp(HyTPButil)
         prop = CreateCOProperty("D86CorrectedCurve", groupIndex, "K")
-        prop.SetPetroProp("bptableutility")
+        prop.SetPetroProp(HyTPButil)
         prop = CreateCOProperty("TBPCurve", groupIndex, "K")
-        prop.SetPetroProp("bptableutility")
+        prop.SetPetroProp(HyTPButil)
         prop = CreateCOProperty("D1160VacCurve", groupIndex, "K")
-        prop.SetPetroProp("bptableutility")
+        prop.SetPetroProp(HyTPButil)
         prop = CreateCOProperty("D1160AtmCurve", groupIndex, "K")
-        prop.SetPetroProp("bptableutility")
+        prop.SetPetroProp(HyTPButil)
 
         'HY 3.0 (MAY 2002)'Will be CO12 in comthermo names (intensive)
         If isHYSYS3() Then

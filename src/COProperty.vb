@@ -576,14 +576,14 @@ crash:
         If Utils.contains(simCase.UtilityObjects.Names, utilityName) Then
             util = simCase.UtilityObjects.Item(utilityName)
         Else
-            util = simCase.UtilityObjects.Add(utilityName, "bptableutility")
+            util = simCase.UtilityObjects.Add(utilityName, COIdentifiers.HyTPButil)
             doRelease = True
         End If
 
         Dim bpUtil As HYSYS.BPTableUtility
         ' A curve is returned only when the petro name is "bptableutility". Otherwise the
         ' result is Nothing.
-        If m_HYPetroPropName = "bptableutility" Then
+        If m_HYPetroPropName = COIdentifiers.HyTPButil Then
             bpUtil = CType(util, HYSYS.BPTableUtility)
             bpUtil.AttachedStream = hyphase.doNotUseStream
             ' The basis is written only when it differs, and it is always left at mass

@@ -114,7 +114,7 @@ Public Class COThClient
         m_COTHCCS.InteractionParameters = m_COTHIP
     End Sub
     Public Function modelIsValid(ByRef modelName As String) As Boolean
-        modelIsValid = (modelName <> "None") And Len(modelName) > 0
+        modelIsValid = (modelName <> COMTh2Hy.g_COTHnoneModel) And Len(modelName) > 0
     End Function
     Public Function initialized() As Boolean
         initialized = Not (m_COTHpropMan Is Nothing)
