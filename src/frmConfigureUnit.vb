@@ -212,7 +212,7 @@ exitSub:
         Dim toset As Boolean
 
         ' Any state other than Unchecked, including Indeterminate, enables logicals.
-        toset = (chkAdjust.CheckState <> 0)
+        toset = (chkAdjust.CheckState <> CheckState.Unchecked)
         If (toset) Then
             parent_Renamed.EnableLogicals.Value = 1
             With fgVariables
